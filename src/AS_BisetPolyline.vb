@@ -238,7 +238,7 @@ Public Class AS_BisetPolyline
     ''' Close follows. With previous (0,0) and new (3,4), Laenge is 5 and the direction is (0.6,
     ''' 0.8).
     ''' </summary>
-    Public Sub Add(ByVal pVertex As AS_BisetKnot, ByVal pUpdateCurrKnot As Boolean)
+    Public Sub Add(ByVal pVertex As AS_BisetKnot, Optional ByVal pUpdateCurrKnot As Boolean = False)
         Dim Laenge As Double
         Dim VertexLast As AS_BisetKnot
         If _Knots.Count = 0 Then
@@ -432,7 +432,7 @@ Public Class AS_BisetPolyline
     ''' recomputed first. With pOnlyChangedKnots only knots whose SetVektoren is set get new handle
     ''' positions, and the others keep theirs, although their tangent vectors are still refreshed.
     ''' </summary>
-    Public Sub Createpolyline(ByVal pSetVectors As Boolean, ByVal pOnlyChangedKnots As Boolean)
+    Public Sub Createpolyline(Optional ByVal pSetVectors As Boolean = False, Optional ByVal pOnlyChangedKnots As Boolean = False)
         Dim KnotIndex As Integer
         Dim KnotLastIndex As Integer
         Dim IsSetKnot() As Boolean

@@ -619,7 +619,7 @@ Partial Public Class AS_DrawEngine
       cosEbene.Origin = New AS_Point3d(currPosX2, currPosY2, currPosZ2)
       ' The entity is bound to the plane that ModelSpace stores under the returned index, not to
       ' the temporary one built here.
-      Dim koordIndex As Integer = ModelSpace.GetkoordinatenIndex(cosEbene)
+      Dim koordIndex As Integer = ModelSpace.GetkoordinatenIndex(cosEbene, 0, 0)
       cosEbene = ModelSpace.Ebene(koordIndex)
 
       Dim newText3D As New AS_Text3d(ModelSpace.CurrID, _
@@ -631,7 +631,7 @@ Partial Public Class AS_DrawEngine
                                                    False, False, textType, _
                                                    AS_FunktionsManger.GraphicProperties, _
                                                    textAlignHor, textAlignVert, _
-                                                   cosEbene, False, _ModelView)
+                                                   cosEbene, False, _ModelView, False, 0)
       ModelSpace.AddEntity(ModelSpace.CurrID, newText3D, newText3D.BoundingBox, _FileSaveIsDirty)
 
     ElseIf pBoundingBoxTyp = 1 Then
@@ -737,7 +737,7 @@ Partial Public Class AS_DrawEngine
 
       Dim cosEbene As AS_CoordinatenSystem = New AS_CoordinatenSystem()
       cosEbene.Origin = New AS_Point3d(currPunktX, currPunktY, currPunktZ)
-      Dim koordIndex As Integer = ModelSpace.GetkoordinatenIndex(cosEbene)
+      Dim koordIndex As Integer = ModelSpace.GetkoordinatenIndex(cosEbene, 0, 0)
       cosEbene = ModelSpace.Ebene(koordIndex)
 
       Dim newKreisPunkt As New AS_Circle3D(ModelSpace.CurrID, koordIndex, 0, 0, _

@@ -28,6 +28,32 @@ Partial Public Class AS_DrawEngine
         Winkel = 10
         Z_Achse = 11
         Achse = 12
+
+        ' Vorschau-Kennungen (glPreviewVertexes.Kenn), von UpdatePreview gelesen
+        LineStart = 0
+        LineNext = 1
+        LineEnd = 2
+        SetColorTempMarker = 4
+        SetLineWidth = 5
+        ' Pickbereiche des Zeichenkreuzes
+        CreukreisMiddle = 30
+        CreukreisWinkel = 31
+        CreukreisZ_Achse = 32
+        Drehachse = 33
+        InPoint_Move_Z = 34
+        Z_Pfeil = 35
+        InOrdinate_00_X = 40
+        InOrdinate_00_X_m = 41
+        InOrdinate_00_X_P = 42
+        InOrdinate_00_X_90 = 43
+        InOrdinate_00_X_90_m = 44
+        InOrdinate_00_X_90_P = 45
+        InOrdinate_00_Y = 46
+        InOrdinate_00_Y_m = 47
+        InOrdinate_00_Y_P = 48
+        InOrdinate_00_Y_90 = 49
+        InOrdinate_00_Y_90_m = 50
+        InOrdinate_00_Y_90_P = 51
     End Enum
 
     Enum AS_Axis3Punkte
@@ -35,6 +61,9 @@ Partial Public Class AS_DrawEngine
         Point1 = 1
         Point2 = 2
         Point3 = 3
+        Punkt1 = Point1
+        Punkt2 = Point2
+        Punkt3 = Point3
     End Enum
 
     Public Enum AS_RubberLineType
@@ -42,6 +71,9 @@ Partial Public Class AS_DrawEngine
         RubberLine = 1
         RubberRechteck = 2
         RubberZaun = 3
+        Line = RubberLine
+        Rectangle = RubberRechteck
+        Polygon = RubberZaun
     End Enum
 
     Structure AS_LineProperties

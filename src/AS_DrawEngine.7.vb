@@ -238,7 +238,7 @@ Partial Public Class AS_DrawEngine
                 'start vertexe für mouse preview
                 glPreviewVertex_Add(5, 1.51, 0, 0)
                 ' The code 4 entry carries the preview colour as R, G, B.
-                glPreviewVertex_Add(4, PreviewColor().R, PreviewColor().G, PreviewColor().B)
+                glPreviewVertex_Add(4, PreviewColor.R, PreviewColor.G, PreviewColor.B)
 
             End If
 
@@ -558,7 +558,7 @@ Partial Public Class AS_DrawEngine
             ' preview.
             If glPreviewVertexesCount = 0 Then
                 glPreviewVertex_Add(5, 1.51, 0, 0)
-                glPreviewVertex_Add(4, PreviewColor().R, PreviewColor().G, PreviewColor().B)
+                glPreviewVertex_Add(4, PreviewColor.R, PreviewColor.G, PreviewColor.B)
 
             End If
 
@@ -705,7 +705,7 @@ Partial Public Class AS_DrawEngine
                 If (glMousePreviewVertexesCount = 0 AndAlso pIsMousePreview = True) OrElse _
                    (glPreviewVertexesCount = 0 AndAlso Not pIsMousePreview) Then
                     'start vertexe für mouse preview
-                    glPreviewVertex_Add(4, PreviewColor().R, PreviewColor().G, PreviewColor().B)
+                    glPreviewVertex_Add(4, PreviewColor.R, PreviewColor.G, PreviewColor.B)
 
                 End If
 

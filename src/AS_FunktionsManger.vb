@@ -14,6 +14,11 @@ Public Class AS_FunktionsManger
         Text
         Layer
         Messen
+        Bogen
+        Ellipsebogen
+        Bemassung
+        Zeichnen_Linien = Linie
+        Zeichnen_Kreis = Kreis
     End Enum
     ''' <summary>
     ''' One key binding; KeyCode is compared with Windows Forms Keys values.
@@ -38,6 +43,18 @@ Public Class AS_FunktionsManger
         Stoss
         Delete
         Unsichtbar
+        Kreis
+        Kreis2
+        Kreis3
+        Aktuelle
+        NachFarbe
+        NachLayer
+        Original
+        Escape
+        NcArrowLeft
+        NcArrowRight
+        NcSearchNext
+        NcSetup
     End Enum
 
     ''' <summary>
@@ -399,10 +416,19 @@ Public Class AS_FunktionsManger
         Linie
         Stab
         Rechteck
+        Line = Linie
+        Bauteil = Stab
+        Primitive = Rechteck
+        AS_2DKoord = Linie
+        Cursor = Stab
+        Tool = Rechteck
     End Enum
     Public Enum AS_DrawStatus
         Draw
         Angle
+        Start = Draw
+        Move = 2
+        Edit = 3
     End Enum
     Public Shared DrawStatus As AS_DrawStatus = AS_DrawStatus.Draw
     Public Shared Draw_IsStatusMove As Boolean = False
@@ -477,6 +503,18 @@ Public Class AS_FunktionsManger
         Markieren
         Layer
         Messen
+        None
+        Nofunction = None
+        Zeichnen = Draw
+        Strecke = Draw
+        Point = Messen ' die Messen-Picks gehen durch den Zweig Point, Strecke von Mouse_Click_or_Move
+        Element = Markieren
+        Elementknoten = Markieren
+        Polygon
+        Platte
+        Entities_Create_Punkt_Group
+        MouseClickOption
+        MouseTouchOption
     End Enum
 #End Region
 #Region "Kreis"
@@ -546,6 +584,14 @@ Public Class AS_FunktionsManger
 #End Region
 #Region "Projekt"
     Public Structure AS_ProjektProperties
+        Enum ENUM_ProjektType
+            Geschossbau = 0
+            Treppe = 1
+        End Enum
+        ' Delete: eine Projektart, die eine .a3d Datei nie setzt
+        Enum AS_Project_Type
+            Delete = -1
+        End Enum
         Dim Type As Integer
         Dim Bauherr As String
         Dim Projekt As String
@@ -590,6 +636,9 @@ Public Class AS_FunktionsManger
         Point
         Line
         Plane
+        Punkt = Point
+        Linie = Line
+        Ebene = Plane
     End Enum
 
     ''' <summary>

@@ -4,6 +4,9 @@
 ''' </summary>
 Public Class AS_Line3D
     Inherits AS_Object3D
+    Public Enum AS_LineTyp
+        Linie = 0
+    End Enum
 
     ' Line Defined by two Points
     '-------------------------------------------------------------------------

@@ -80,6 +80,11 @@ Public Class AS_ModelView
             Return _Fonts.Count
         End Get
     End Property
+    Public ReadOnly Property Fonts(ByVal pIndex As Integer) As AS_Font
+        Get
+            Return Font(pIndex)
+        End Get
+    End Property
     Default Public ReadOnly Property Font(ByVal pIndex As Integer) As AS_Font
         Get
             ' The index is the position in the key-sorted order of _Fonts, not the order of

@@ -31,7 +31,17 @@ Public Class AS_Panel
     ''' a list copies every field. Changing that copy leaves the stored record as it was until it is
     ''' written back.
     ''' </summary>
+    Enum AS_BearbKorrekturTyp As Byte
+        Rechts = 1
+        Links = 2
+    End Enum
     Structure AS_Bearb
+        Enum AS_Typ As Byte
+            BohrungOben
+            Fraesen
+            Saegen
+            NutTasche
+        End Enum
         ''' <summary>
         ''' A record created with New has every number at zero and every flag False. That makes
         ''' IsEnabled False and ToolIndex 0 until they are set.

@@ -287,6 +287,9 @@ Partial Public Class AS_Plate
         Fraesung = 3
         Zapfen = 4
         Zinken = 5
+        Rechtecktasche = Tasche
+        Saegeschnitt = Saegenut
+        TestLoch = 6
     End Enum
 
 
@@ -306,6 +309,17 @@ Partial Public Class AS_Plate
         PostFront
         PostBottom
         PostBack
+        MultiPurposeTop
+        MultiPurposeBottom
+        Saegen
+        SeiteEinschnitt1
+        SeiteEinschnitt2
+        SeiteEinschnittLoechle1
+        SeiteEinschnittLoechle2
+        BridgesTop
+        BridgesFront
+        BridgesBottom
+        BridgesBack
     End Enum
 
     Enum AS_CncFraesType

@@ -9,6 +9,11 @@ Public Class AS_PlattenEbene
         Seitlich
         SeitlichMitte
         SeitlichUnten
+        Oben = VonOben
+        Unten = VonUnten
+        Rechts = 5
+        Links = 6
+        Vorne = 7
     End Enum
     Private _Position As AS_Point2d
     Private _Vektor As AS_Vector2d

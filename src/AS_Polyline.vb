@@ -4,6 +4,16 @@
 ''' open polyline has no outgoing segment of its own.
 ''' </summary>
 Public Class AS_Polyline
+    ' Kennungen der Vertexe (GL_polylineVertex.Kenn) eines AS_ViewerObject, wie die .a3d Datei sie liefert
+    Public Const MagnetStartMitte As Integer = 0
+    Public Const Normal As Integer = 1
+    Public Const StopPunkt As Integer = 2
+    Public Const PolylineStart As Integer = 4
+    Public Const Punkt As Integer = 10
+    Public Const MagnetstartOben As Integer = 11
+    Public Const MagnetstartUnten As Integer = 12
+    Public Const Freihandspline As Integer = 50
+    Public Const Bogenmitte As Integer = 51
     ''' <summary>
     ''' Add stores the passed vertex object itself and writes CurrentLaenge, directions and
     ''' ParallelX/Y into it. A vertex must not be shared with another polyline.

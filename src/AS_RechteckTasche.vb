@@ -17,6 +17,14 @@ Public Class AS_RechteckTasche
         FalzStirnUntenSchlichten
         FalzObenSchlichten
         FalzUntenSchlichten
+        PostT
+        PostQ1
+        PostQ2
+        PostV
+        PostB
+        PostH1
+        PostH2
+        PostKR
     End Enum
 
     ''' <summary>

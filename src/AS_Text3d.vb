@@ -20,6 +20,7 @@ Public Class AS_Text3d
         Left
         Middle
         Right
+        Center = Middle
     End Enum
 
     Private _Text() As String

@@ -35,6 +35,20 @@ Public Class AS_ViewerObject
         Wandriegel
         Dach
         TuerFenster
+        Punkt_Klein
+        Punkt_Selected_Klein
+        Punkt_Groß
+        Punkt_Angrenzende
+        Punkt_Group_Center_HoverSelected
+        Punkt_Hover
+        Wall_Center_Line
+        Line_Red
+        Line_Schwarz
+        Line_Hell_Hell_Blue
+        Punkt_Angrenzende_Selected
+        Punkt_in_Kreis
+        Linie_Schnitt_Point
+        Linie_Schnitt_Point_Hover
 
     End Enum
 
@@ -170,10 +184,10 @@ Public Class AS_ViewerObject
 
             'Es wird geprüft, ob es sich bei dem ViewerObject um eine polyline mit Magnettransformation handelt
 
-            If (Me.VertexList(0).Kenn = AS_glDrawing.AS_Polyline.PolylineStart AndAlso
-             (Me.VertexList(1).Kenn = AS_glDrawing.AS_Polyline.MagnetstartOben OrElse
-              Me.VertexList(1).Kenn = AS_glDrawing.AS_Polyline.MagnetstartUnten) AndAlso
-             Me.VertexList(2).Kenn = AS_glDrawing.AS_Polyline.MagnetStartMitte) Then
+            If (Me.VertexList(0).Kenn = AS_Polyline.PolylineStart AndAlso
+             (Me.VertexList(1).Kenn = AS_Polyline.MagnetstartOben OrElse
+              Me.VertexList(1).Kenn = AS_Polyline.MagnetstartUnten) AndAlso
+             Me.VertexList(2).Kenn = AS_Polyline.MagnetStartMitte) Then
 
                 StartNewLine = True
                 lineindex = 0

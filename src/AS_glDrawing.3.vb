@@ -292,7 +292,7 @@ Partial Public Class AS_glDrawing
         Dim dpCorrect As Boolean
 
         If pIsOrtho Then
-            Dim wvt As AS_Matrix4 = _glCamera.TargetKoord
+            Dim wvt As AS_CoordinatenSystem = _glCamera.TargetKoord
             tmpVek0_X = wvt.Origin.X
             tmpVek0_Y = wvt.Origin.Y
             tmpVek0_Z = wvt.Origin.Z

@@ -339,6 +339,20 @@ Partial Public Class AS_glDrawing
     FunktionScaledSelect
     Rubberband
     All
+    ArrowDatum = Arrow
+    DirInfo = Arrow
+    Grid = World
+    Entities = WorldAdd
+    CurrentPlane = CurrPlane
+    Movings = Moving
+    SovingObjects = Moving
+    Funktions = Funktion
+    UietEntities = Funktion
+    FunktionsScaled = FunktionScaled
+    FunctionScaledEntities = FunktionScaled
+    FunktionSelectEnties = FunktionSelect
+    FunktionSelectScaled = FunktionScaledSelect
+    FunktionScaledSelectEnties = FunktionScaledSelect
   End Enum
 
   Private Structure AS_Hitline1
@@ -367,6 +381,13 @@ Partial Public Class AS_glDrawing
     OnlyStart
     OnlyEnd
     None
+    Full = All
+    NoP2 = LineAndStart
+    NoP1 = LineAndEnd
+    OnlyCenter = LineAndNone
+    WithExtendP2
+    WithExtendP1
+    WithExtend
   End Enum
 
   Public Enum AS_LayerType
@@ -385,6 +406,19 @@ Partial Public Class AS_glDrawing
     Kreutz_Achsen_Grau = 1031
     Kreutz_EbenenScheibe = 1033
     Kreutz_EbenenScheibeGrundLinie = 1034
+    Kreutz_Hellblau = 1035
+    Kreutz_Dunkelblau = 1036
+    Kreutz_Black = 1037
+    Kreutz_Blau_Hell_Trans = 1038
+    Kreutz_Ebene_Dunkelblau_Transparent = 1039
+    Kreutz_Dunkelblau_Dick_4 = 1040
+    Kreutz_Hellblau_Trans = 1041
+    Kreutz_Hellblau_Umkreis = 1042
+    Kreutz_Hellblau_Trans_Trans = 1043
+    Kreutz_Orange = 1044
+    Kreutz_Gelb = 1045
+    Kreutz_Hellblau_Pfeil = 1046
+    Kreutz_Dunkelblau_Quad = 1047
   End Enum
 
 

@@ -1,6 +1,63 @@
 Imports System.Runtime.InteropServices
 
 Public Class GL
+    ' OpenGL Konstanten, wie sie GL.GL_x gelesen werden (Werte aus gl.h)
+    Public Const GL_3D As UInteger = &H601
+    Public Const GL_3D_COLOR As UInteger = &H602
+    Public Const GL_AMBIENT As UInteger = &H1200
+    Public Const GL_AMBIENT_AND_DIFFUSE As UInteger = &H1602
+    Public Const GL_BGR As UInteger = &H80E0
+    Public Const GL_BITMAP_TOKEN As UInteger = &H704
+    Public Const GL_BLEND As UInteger = &HBE2
+    Public Const GL_COLOR_BUFFER_BIT As UInteger = &H4000
+    Public Const GL_COLOR_MATERIAL As UInteger = &HB57
+    Public Const GL_COMPILE As UInteger = &H1300
+    Public Const GL_COMPILE_AND_EXECUTE As UInteger = &H1301
+    Public Const GL_COPY_PIXEL_TOKEN As UInteger = &H706
+    Public Const GL_DEPTH_BUFFER_BIT As UInteger = &H100
+    Public Const GL_DEPTH_TEST As UInteger = &HB71
+    Public Const GL_DIFFUSE As UInteger = &H1201
+    Public Const GL_DRAW_PIXEL_TOKEN As UInteger = &H705
+    Public Const GL_FEEDBACK As UInteger = &H1C01
+    Public Const GL_FRONT As UInteger = &H404
+    Public Const GL_LEQUAL As UInteger = &H203
+    Public Const GL_LESS As UInteger = &H201
+    Public Const GL_LIGHT0 As UInteger = &H4000
+    Public Const GL_LIGHTING As UInteger = &HB50
+    Public Const GL_LINEAR As UInteger = &H2601
+    Public Const GL_LINES As UInteger = &H1
+    Public Const GL_LINE_LOOP As UInteger = &H2
+    Public Const GL_LINE_RESET_TOKEN As UInteger = &H707
+    Public Const GL_LINE_STIPPLE As UInteger = &HB24
+    Public Const GL_LINE_TOKEN As UInteger = &H702
+    Public Const GL_MODELVIEW As UInteger = &H1700
+    Public Const GL_ONE_MINUS_SRC_ALPHA As UInteger = &H303
+    Public Const GL_PASS_THROUGH_TOKEN As UInteger = &H700
+    Public Const GL_POINTS As UInteger = &H0
+    Public Const GL_POINT_TOKEN As UInteger = &H701
+    Public Const GL_POLYGON As UInteger = &H9
+    Public Const GL_POLYGON_OFFSET_FILL As UInteger = &H8037
+    Public Const GL_POLYGON_TOKEN As UInteger = &H703
+    Public Const GL_POSITION As UInteger = &H1203
+    Public Const GL_PROJECTION As UInteger = &H1701
+    Public Const GL_QUADS As UInteger = &H7
+    Public Const GL_RENDER As UInteger = &H1C00
+    Public Const GL_RGB As UInteger = &H1907
+    Public Const GL_RGB8 As UInteger = &H8051
+    Public Const GL_SHININESS As UInteger = &H1601
+    Public Const GL_SPECULAR As UInteger = &H1202
+    Public Const GL_SRC_ALPHA As UInteger = &H302
+    Public Const GL_TEXTURE_2D As UInteger = &HDE1
+    Public Const GL_TEXTURE_MAG_FILTER As UInteger = &H2800
+    Public Const GL_TEXTURE_MIN_FILTER As UInteger = &H2801
+    Public Const GL_TRIANGLES As UInteger = &H4
+    Public Const GL_TRIANGLE_FAN As UInteger = &H6
+    Public Const GL_TRIANGLE_STRIP As UInteger = &H5
+    Public Const GL_UNPACK_ALIGNMENT As UInteger = &HCF5
+    Public Const GL_UNPACK_ROW_LENGTH As UInteger = &HCF2
+    Public Const GL_UNPACK_SKIP_PIXELS As UInteger = &HCF4
+    Public Const GL_UNPACK_SKIP_ROWS As UInteger = &HCF3
+    Public Const GL_UNSIGNED_BYTE As UInteger = &H1401
 
     ''' <summary>
     ''' Filled by the tessellation callbacks at index _CodeVertexcount. The caller must allocate
