@@ -223,6 +223,7 @@ Public Class AS_MultiLing
             If WriteToFile Then
                 'neu Component
                 InsertInFile(pSection, pIndex, pString, pKomment, pControlName)
+                Return pString
             End If
         End If
 
