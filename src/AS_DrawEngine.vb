@@ -977,14 +977,14 @@ Partial Public Class AS_DrawEngine
                 ' Move and Tilting mode
                 ' Oder mittlere Maus Radtaste gedrückt
                 '
-                _MovingInProgress = True
+                _TiltingInProgress = True
 
             ElseIf Button = Windows.Forms.MouseButtons.Right Then
                 '
                 ' Move and Tilting mode
                 ' Rechte Maustaste
                 '
-                _TiltingInProgress = True
+                _MovingInProgress = True
 
 
             End If

@@ -38,15 +38,25 @@ Public Class A3d
         Next
     End Sub
 
-    ' Quader von (x1,y1,z1) bis (x2,y2,z2), sechs Flaechen in einer Farbe
-    Public Sub Quader(ByVal pFarbe As Color, ByVal x1 As Single, ByVal y1 As Single, ByVal z1 As Single, ByVal x2 As Single, ByVal y2 As Single, ByVal z2 As Single)
+    ' Quader von (x1,y1,z1) bis (x2,y2,z2): die Deckflaeche in pOben, die anderen in pFarbe
+    Public Sub Quader(ByVal pFarbe As Color, ByVal pOben As Color, ByVal x1 As Single, ByVal y1 As Single, ByVal z1 As Single, ByVal x2 As Single, ByVal y2 As Single, ByVal z2 As Single)
         Flaeche(pFarbe, {0, 0, -1}, {x1, y1, z1}, {x1, y2, z1}, {x2, y2, z1}, {x2, y1, z1})
-        Flaeche(pFarbe, {0, 0, 1}, {x1, y1, z2}, {x2, y1, z2}, {x2, y2, z2}, {x1, y2, z2})
+        Flaeche(pOben, {0, 0, 1}, {x1, y1, z2}, {x2, y1, z2}, {x2, y2, z2}, {x1, y2, z2})
         Flaeche(pFarbe, {0, -1, 0}, {x1, y1, z1}, {x2, y1, z1}, {x2, y1, z2}, {x1, y1, z2})
         Flaeche(pFarbe, {0, 1, 0}, {x1, y2, z1}, {x1, y2, z2}, {x2, y2, z2}, {x2, y2, z1})
         Flaeche(pFarbe, {-1, 0, 0}, {x1, y1, z1}, {x1, y1, z2}, {x1, y2, z2}, {x1, y2, z1})
         Flaeche(pFarbe, {1, 0, 0}, {x2, y1, z1}, {x2, y2, z1}, {x2, y2, z2}, {x2, y1, z2})
     End Sub
+
+    ' das Modell der Tests: eine Stufe (Deckflaeche gruen, Oberkante 0.2) und eine Platte (Deckflaeche
+    ' magenta, Oberkante 0.8), Projektdaten 900-904
+    Public Shared Function Treppe() As A3d
+        Dim d As New A3d
+        d.Text(900, "Treppe") : d.Text(901, "Meier") : d.Text(902, "Haus 7") : d.Text(903, "Ulm") : d.Text(904, "Hauptstr. 1")
+        d.Objekt(1001) : d.Quader(Color.FromArgb(200, 160, 100), Color.FromArgb(40, 200, 40), -0.5, -0.5, 0, 0.5, 0.5, 0.2)
+        d.Objekt(4001) : d.Quader(Color.FromArgb(60, 120, 200), Color.FromArgb(200, 40, 200), 1, -0.5, 0, 2, 0.5, 0.8)
+        Return d
+    End Function
 
     Public Function Speichern(ByVal pName As String) As String
         Dim lPfad As String = Path.Combine(Path.GetTempPath(), pName)

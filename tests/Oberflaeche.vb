@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 Imports System.Drawing
+Imports System.Diagnostics
 
 ''' <summary>
 ''' Hilfen der Tests: alles, was die Oberflaeche anfasst, laeuft auf einem eigenen Thread, wie im
@@ -122,15 +123,49 @@ Public Module Oberflaeche
                      End Function)
     End Function
 
-    ' Anzahl der Bildpunkte, deren Farbe nahe pFarbe liegt (je Kanal pToleranz)
-    Public Function Punkte(ByVal pBild As Bitmap, ByVal pFarbe As Color, Optional ByVal pToleranz As Integer = 40) As Integer
+    Public Function Gruen(ByVal c As Color) As Boolean
+        Return CInt(c.G) > c.R + 60 AndAlso CInt(c.G) > c.B + 60
+    End Function
+    Public Function Magenta(ByVal c As Color) As Boolean
+        Return CInt(c.R) > c.G + 60 AndAlso CInt(c.B) > c.G + 60
+    End Function
+
+    ' Bildpunkte, auf die pArt passt: Anzahl und Schwerpunkt
+    Public Function Punkte(ByVal pBild As Bitmap, ByVal pArt As Func(Of Color, Boolean), Optional ByRef pMitte As Point = Nothing) As Integer
         Dim lAnzahl As Integer = 0
+        Dim sx As Long = 0, sy As Long = 0
         For y As Integer = 0 To pBild.Height - 1 Step 2
             For x As Integer = 0 To pBild.Width - 1 Step 2
-                Dim c As Color = pBild.GetPixel(x, y)
-                If Math.Abs(c.R - CInt(pFarbe.R)) <= pToleranz AndAlso Math.Abs(c.G - CInt(pFarbe.G)) <= pToleranz AndAlso Math.Abs(c.B - CInt(pFarbe.B)) <= pToleranz Then lAnzahl += 1
+                If pArt(pBild.GetPixel(x, y)) Then
+                    lAnzahl += 1 : sx += x : sy += y
+                End If
             Next
         Next
+        If lAnzahl > 0 Then pMitte = New Point(CInt(sx \ lAnzahl), CInt(sy \ lAnzahl))
         Return lAnzahl
+    End Function
+
+    ' Datei > Oeffnen wie ein Benutzer: der Dateidialog bekommt Pfad und Enter ueber X (xdotool)
+    Public Sub Oeffnen(ByVal pKnopf As ToolStripItem, ByVal pPfad As String)
+        Dim lTipper = Tasks.Task.Run(Sub()
+                                         Process.Start("bash", "-c 'timeout 10 xdotool search --sync --onlyvisible --name ^Open$ >/dev/null'").WaitForExit()
+                                         Thread.Sleep(300)
+                                         Process.Start("xdotool", "type --delay 10 " & pPfad).WaitForExit()
+                                         Process.Start("xdotool", "key Return").WaitForExit()
+                                     End Sub)
+        Ausfuehren(Sub() pKnopf.PerformClick())
+        lTipper.Wait()
+        Warten(300)
+    End Sub
+
+    Public Function Schnittstelle() As CyviNor.AS_DrawInterface
+        Return CType(Feld(Hauptfenster, "_DrawInterface"), CyviNor.AS_DrawInterface)
+    End Function
+
+    ' Zielpunkt (0-2) und Blickrichtung (3-5) der Kamera
+    Public Function Kamera() As Double()
+        Dim lPanel As CyviNor.AS_Panel = CType(Feld(Hauptfenster, "_Panel"), CyviNor.AS_Panel)
+        Dim k = CType(Feld(lPanel.ModelView, "_GL_Drawing"), CyviNor.AS_glDrawing).CameraTargetKoord
+        Return {k.Origin.X, k.Origin.Y, k.Origin.Z, k.VektorZ.X, k.VektorZ.Y, k.VektorZ.Z}
     End Function
 End Module
