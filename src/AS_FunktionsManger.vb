@@ -382,10 +382,10 @@ Public Class AS_FunktionsManger
     Public Shared LayerProperties As AS_LayerProperties
 
     ''' <summary>
-    ''' IsVisible must already hold at least 16 elements; the structure default leaves it Nothing.
+    ''' IsVisible must already be allocated; the structure default leaves it Nothing.
     ''' </summary>
     Public Shared Sub Layers_Reset()
-        For idx As Integer = 0 To 15
+        For idx As Integer = 0 To LayerProperties.IsVisible.Length - 1
             LayerProperties.IsVisible(idx) = True
         Next
     End Sub

@@ -339,8 +339,9 @@ Public Class AS_ModelSpace
     Public Sub LayersInit()
         With AS_FunktionsManger.LayerProperties
             .LayerMaxRows = 20
-            ' New Boolean(16) gives 17 entries, indexes 0 to 16.
-            .IsVisible = New Boolean(16) {}
+            ' One entry for each part type (AS_ViewerObject.AS_Typ Stufe to TuerFenster), whose
+            ' number is its layer; the boxes switch 0 to 15.
+            .IsVisible = New Boolean(AS_ViewerObject.AS_Typ.TuerFenster) {}
 
             AS_FunktionsManger.Layers_Reset()
         End With
