@@ -23,7 +23,7 @@ Public Class uscDrawGraphic
     ''' IDs: Text 1 Hoehe, 2 Winkel, 3 unterstrichen, 4 mit Rahmen, 5 Ausrichtung, 6 Textzeilen;
     ''' Stab 10 Breite; Platte 20 Breite, 21 Dicke, 22 Hoehe, 23 Hoehe ist Oberkante;
     ''' Kreis/Bogen/Ellipsebogen 30 Radius, 31 Radius 2, 32 Startwinkel, 33 Endwinkel, 34 Linien,
-    ''' 36-39 Kreisart, 41/42 Einzellinien oder Linienzug.
+    ''' 36-39 Kreisart, 41/42 Einzellinien oder Linienzug; bei allen 40 die Farbe (QB Farbindex).
     ''' </summary>
     Public Sub UpdateControls()
         Dim c As Windows.Forms.Control.ControlCollection = Me.Controls
@@ -72,7 +72,30 @@ Public Class uscDrawGraphic
                     _FocusTag = 30
             End Select
         End With
+        If _FocusTag > -1 Then
+            _ControlDesigner.AddControls(40, AS_ControlDesigner.AS_InputType.Color, 180, 30, 60, 0, AS_MultiLing.Text("DrawGraphic", 24, "Farbe", "", ""), 40, Farbe, c, False, True, 0, True, f)
+        End If
     End Sub
+
+    ' die Linienfarbe der laufenden Funktion
+    Private Property Farbe As Integer
+        Get
+            Select Case AS_FunktionsManger.Funktion
+                Case AS_FunktionsManger.AS_Funktion.Text : Return AS_FunktionsManger.TextProperties.Graphics.LineQbColor
+                Case AS_FunktionsManger.AS_Funktion.Stab : Return AS_FunktionsManger.StabProperties.Graphics.LineQbColor
+                Case AS_FunktionsManger.AS_Funktion.Platte : Return AS_FunktionsManger.PlateProperties.Graphics.LineQbColor
+                Case Else : Return AS_FunktionsManger.KreisProperties.Graphics.LineQbColor
+            End Select
+        End Get
+        Set(ByVal value As Integer)
+            Select Case AS_FunktionsManger.Funktion
+                Case AS_FunktionsManger.AS_Funktion.Text : AS_FunktionsManger.TextProperties.Graphics.LineQbColor = value
+                Case AS_FunktionsManger.AS_Funktion.Stab : AS_FunktionsManger.StabProperties.Graphics.LineQbColor = value
+                Case AS_FunktionsManger.AS_Funktion.Platte : AS_FunktionsManger.PlateProperties.Graphics.LineQbColor = value
+                Case Else : AS_FunktionsManger.KreisProperties.Graphics.LineQbColor = value
+            End Select
+        End Set
+    End Property
 
     Public Function SetFocus() As Boolean
         Return _ControlDesigner.SetFocus(_FocusTag)
@@ -118,6 +141,7 @@ Public Class uscDrawGraphic
     End Sub
 
     Public Sub ControlDesigner_SelectedItemChanged(ByVal pID As Integer, ByVal pValue As Integer)
+        If pID = 40 Then Farbe = pValue
     End Sub
 
     Public Sub ControlDesigner_Check_Changed(ByVal pID As Integer, ByVal pValue As Double)
