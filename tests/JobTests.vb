@@ -74,6 +74,9 @@ Public Class JobTests
         Punkte(b, AddressOf Gruen, p1)
         Punkte(b, AddressOf Magenta, p2)
         Ausfuehren(Sub() f.toolMessen.PerformClick())
+        ' Schweben hebt die Flaeche unter der Maus hervor
+        Maus("Move", MouseButtons.None, p1.X, p1.Y)
+        Assert.NotEqual(b.GetPixel(p1.X, p1.Y), Bild().GetPixel(p1.X, p1.Y))
         For Each p As Point In {p1, p2}
             Maus("Move", MouseButtons.None, p.X, p.Y)
             Maus("Down", MouseButtons.Left, p.X, p.Y)
