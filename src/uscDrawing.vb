@@ -3,14 +3,12 @@
 ''' </summary>
 Public Class uscDrawing
 
-    Private _frmMain As frmMain
     Private _hDC As Integer = 0
     Public Property DrawInterface As AS_DrawInterface
     Public Property Panel As AS_Panel
 
     Public Sub New(ByVal pFrmMain As frmMain)
         InitializeComponent()
-        _frmMain = pFrmMain
         ' Platzhalter fuer die 16 Bilder der Werkzeugleiste (2/3 Winkel, 6/7 Verschieben, 8/9 Verbinden,
         ' 10/11 Frei, 12/13 3D, 14/15 Ortho)
         For i As Integer = 0 To 15

@@ -4,11 +4,8 @@
 ''' </summary>
 Public Class uscMessen
 
-    Private _DrawInterface As AS_DrawInterface
-
     Public Sub New(ByVal pDrawInterface As AS_DrawInterface)
         InitializeComponent()
-        _DrawInterface = pDrawInterface
         lblDraw.Text = AS_MultiLing.Text("uscMessen", 1, " Messen", "", "lblDraw")
         UpdateControls()
     End Sub

@@ -3,11 +3,8 @@
 ''' </summary>
 Public Class uscProjekt
 
-    Private _DrawInterface As AS_DrawInterface
-
     Public Sub New(ByVal pDrawInterface As AS_DrawInterface)
         InitializeComponent()
-        _DrawInterface = pDrawInterface
         lblDraw.Text = AS_MultiLing.Text("uscProjekt", 1, " Projekt", "", "lblDraw")
         lblType.Text = AS_MultiLing.Text("uscProjekt", 2, "Projektart", "", "lblType")
         lblBauherr.Text = AS_MultiLing.Text("uscProjekt", 3, "Bauherr", "", "lblBauherr")

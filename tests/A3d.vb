@@ -14,13 +14,13 @@ Public Class A3d
         w.Write(pCode) : w.Write(pU) : w.Write(pV) : w.Write(pZ) : w.Write(pX) : w.Write(pY)
     End Sub
 
-    ' ganzer Text (Endung 3)
-    Public Sub Text(ByVal pSchluessel As Integer, ByVal pText As String)
+    ' Text mit Endung 3 (ganz), 0 (Anfang), 1 (Mitte) oder 2 (Ende)
+    Public Sub Text(ByVal pSchluessel As Integer, ByVal pText As String, Optional ByVal pEndung As Integer = 3)
         Dim lBytes(19) As Byte
         Dim lText() As Byte = Encoding.UTF8.GetBytes(pText)
         Array.Copy(lText, lBytes, Math.Min(19, lText.Length))
         Dim w As New BinaryWriter(_Daten)
-        w.Write((pSchluessel + 100) * 10 + 3)
+        w.Write((pSchluessel + 100) * 10 + pEndung)
         w.Write(lBytes)
     End Sub
 

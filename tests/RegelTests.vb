@@ -30,10 +30,7 @@ Public Class RegelTests
         ' Projekt in drei Stuecken: Anfang (Endung 0), Mitte (1), Ende (2); 905 wird uebergangen
         Dim lTeile() As String = {"Einfamilienhaus am", " See, Bauabschnitt ", "Nord"}
         For i As Integer = 0 To 2
-            Dim lBytes(19) As Byte
-            Dim t() As Byte = System.Text.Encoding.UTF8.GetBytes(lTeile(i))
-            Array.Copy(t, lBytes, t.Length)
-            d.Satz((902 + 100) * 10 + {0, 1, 2}(i), BitConverter.ToSingle(lBytes, 0), BitConverter.ToSingle(lBytes, 4), BitConverter.ToSingle(lBytes, 8), BitConverter.ToSingle(lBytes, 12), BitConverter.ToSingle(lBytes, 16))
+            d.Text(902, lTeile(i), i)
         Next
         d.Text(905, "nichts")
         For Each lTyp As Integer In {2003, 999}
