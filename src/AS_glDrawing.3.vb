@@ -71,7 +71,7 @@ Partial Public Class AS_glDrawing
                         _TextureIndex = pModelview.Texturen.Keys(TexturIndex)
                         strTexturPath = pModelview.Texturen.Values(TexturIndex)
                         If strTexturPath.Length > 0 Then
-                            strImagePath = Application.StartupPath & "\Texturen\" & strTexturPath
+                            strImagePath = IO.Path.Combine(Application.StartupPath, "Texturen", strTexturPath)
                             If IO.File.Exists(strImagePath) Then
                                 TextureLoaded(_TextureIndex) = True
                                 bmp = New Bitmap(strImagePath)

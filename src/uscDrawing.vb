@@ -29,8 +29,11 @@ Public Class uscDrawing
 
     Private Sub picGLView_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles picGLView.Resize
         If _hDC = 0 Then Exit Sub
-        Panel.ModelView.SetViewPort(picGLView.Width, picGLView.Height)
-        Display()
+        ' erst wenn Mono die neue Groesse an das X Fenster geschickt hat, sonst zeichnet GL in der alten
+        BeginInvoke(New MethodInvoker(Sub()
+                                          Panel.ModelView.SetViewPort(picGLView.Width, picGLView.Height)
+                                          Display()
+                                      End Sub))
     End Sub
 
     Private Sub picGLView_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picGLView.Paint

@@ -25,6 +25,12 @@ Public Class JobTests
         Assert.NotEqual(b.GetPixel(b.Width \ 2, 5), b.GetPixel(b.Width \ 2, b.Height - 5))
         Dim lEcke = b.Clone(New Rectangle(0, b.Height - 80, 80, 80), b.PixelFormat)
         Assert.True(Punkte(lEcke, Function(c) c.R > 180 AndAlso c.G < 80 AndAlso c.B < 80) > 0)
+        ' nach einer Groessenaenderung fuellt die Ansicht die Flaeche, oben ohne schwarzen Streifen
+        For Each lGroesse As Size In {New Size(1200, 950), New Size(1024, 768)}
+            Ausfuehren(Sub() f.Size = lGroesse)
+            b = Bild()
+            Assert.Equal(0, Punkte(b.Clone(New Rectangle(0, 0, b.Width, 20), b.PixelFormat), Function(c) CInt(c.R) + c.G + c.B < 60))
+        Next
     End Sub
 
     <Fact>

@@ -62,6 +62,25 @@ Public Class RegelTests
         Assert.True(AS_DrawEngine.glDrawLinesCount >= lOhne + 12)
     End Sub
 
+    <Fact>
+    Public Sub A3d_Textur_aus_dem_Ordner_Texturen()
+        Dim lOrdner As String = Path.Combine(System.Windows.Forms.Application.StartupPath, "Texturen")
+        Directory.CreateDirectory(lOrdner)
+        Using lTextur As New Bitmap(64, 64)
+            Graphics.FromImage(lTextur).Clear(Color.Yellow)
+            lTextur.Save(Path.Combine(lOrdner, "holz.bmp"), Imaging.ImageFormat.Bmp)
+        End Using
+        ' Text 1013: Textur 1; die Flaeche traegt im Farbsatz (4) Y = 1 und in den Ecken S, T
+        Dim d As New A3d
+        d.Text(1, "holz.bmp")
+        d.Objekt(1001)
+        d.Satz(4, 60, 120, 200, 255, 1)
+        d.Satz(12, 0, 0, 1)
+        d.Satz(0, 0, 0, 0.2, 0, 0) : d.Satz(1, 1, 0, 0.2, 1, 0) : d.Satz(1, 1, 1, 0.2, 1, 1) : d.Satz(2, 0, 1, 0.2, 0, 1)
+        Oeffnen(Hauptfenster.toolOeffnen, d.Speichern("textur.a3d"))
+        Assert.True(Punkte(Bild(), Function(c) c.R > 150 AndAlso c.G > 150 AndAlso CInt(c.B) < c.R - 100) > 50)
+    End Sub
+
     Private Shared Function P(ByVal x As Double, ByVal y As Double, ByVal z As Double) As AS_Point3d
         Return New AS_Point3d(x, y, z)
     End Function
