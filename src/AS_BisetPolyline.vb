@@ -876,10 +876,11 @@ Public Class AS_BisetPolyline
 
     Public Function SetKnotNeigung(ByVal pIndex As Integer, ByVal pNeigung As Double) As Boolean
 
-        If pIndex > -1 AndAlso pIndex < _Polyline.Count Then
+        If pIndex > -1 AndAlso pIndex < _Knots.Count Then
             Dim Knot As AS_BisetKnot
             Knot = _Knots.Item(pIndex)
             Knot.Neigung = pNeigung
+            Return True
         End If
 
     End Function
@@ -1094,6 +1095,8 @@ Public Class AS_BisetPolyline
         ' A closed outline left with fewer than three knots becomes open.
         If _IsClosed AndAlso _Knots.Count < 3 Then
             _IsClosed = False
+        ElseIf _IsClosed Then
+            Close(False)
         End If
         If pSetVektoren Then
             Createpolyline(True, True)
