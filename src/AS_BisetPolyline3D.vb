@@ -207,6 +207,14 @@ Public Class AS_BisetPolyline3D
                 End If
                 lastIx = newIx
             Next
+            If AddEntities = 2 Then
+                szX_min = Math.Min(AS_DrawEngine.glDrawLines(lastIx).p2X, szX_min)
+                szX_max = Math.Max(AS_DrawEngine.glDrawLines(lastIx).p2X, szX_max)
+                szY_min = Math.Min(AS_DrawEngine.glDrawLines(lastIx).p2Y, szY_min)
+                szY_max = Math.Max(AS_DrawEngine.glDrawLines(lastIx).p2Y, szY_max)
+                szZ_min = Math.Min(AS_DrawEngine.glDrawLines(lastIx).p2Z, szZ_min)
+                szZ_max = Math.Max(AS_DrawEngine.glDrawLines(lastIx).p2Z, szZ_max)
+            End If
             ''Update BoundingBox
             BoundingBox = New AS_BoundingBox(szX_max, szX_min, szY_max, szY_min, szZ_max, szZ_min)
         End If
@@ -315,7 +323,7 @@ Public Class AS_BisetPolyline3D
                 ' start is two knots on, the far corner, wrapped into range. For example, with
                 ' Count 4 and n 3, the start is 5 - 4 = 1.
                 If Mathe.VektorLaengs2d(bkn0.X, bkn0.Y, bkn1.X, bkn1.Y, vx, vy) < AS_Static.IdentischToleranz Then
-                    If Mathe.TransformBy(0, 0, _RechteckVektor.Y, -_RechteckVektor.X, vx, vy) < AS_Static.IdentischToleranz Then
+                    If Math.Abs(Mathe.TransformBy(0, 0, _RechteckVektor.Y, -_RechteckVektor.X, vx, vy)) < AS_Static.IdentischToleranz Then
                         If Mathe.TransformBy(0, 0, _RechteckVektor.X, _RechteckVektor.Y, vx, vy) > 0 Then
                             sch_start = n
                         Else
