@@ -360,9 +360,9 @@ Public Class AS_Bohrung
         pData(pDataIndex).X = CSng(pCoordinaten.Origin.X)
         pData(pDataIndex).Y = CSng(pCoordinaten.Origin.Y)
         pData(pDataIndex).Z = CSng(pCoordinaten.Origin.Z)
-        pData(pDataIndex).UntenX = CSng(pData(pDataIndex).X + -_Tiefe * pCoordinaten.VektorZ.X)
-        pData(pDataIndex).UntenY = CSng(pData(pDataIndex).Y + -_Tiefe * pCoordinaten.VektorZ.Y)
-        pData(pDataIndex).UntenZ = CSng(pData(pDataIndex).Z + -_Tiefe * pCoordinaten.VektorZ.Z)
+        pData(pDataIndex).UntenX = CSng(pData(pDataIndex).X + -pTiefe * pCoordinaten.VektorZ.X)
+        pData(pDataIndex).UntenY = CSng(pData(pDataIndex).Y + -pTiefe * pCoordinaten.VektorZ.Y)
+        pData(pDataIndex).UntenZ = CSng(pData(pDataIndex).Z + -pTiefe * pCoordinaten.VektorZ.Z)
         Dim pX As Double
         Dim pY As Double
         Dim i As Integer
@@ -520,6 +520,9 @@ Public Class AS_Bohrung
                 pNewY = Mathe.TransformBy(0, 0, -pVektorY, pVektorX, _Position.X, _Position.Y)
                 _Position.X = pNewX
                 _Position.Y = pNewY
+                pNewX = Mathe.TransformBy(0, 0, pVektorX, pVektorY, _WinkelVektor.X, _WinkelVektor.Y)
+                pNewY = Mathe.TransformBy(0, 0, -pVektorY, pVektorX, _WinkelVektor.X, _WinkelVektor.Y)
+                _WinkelVektor = New AS_Vector2d(pNewX, pNewY)
             Case AS_PlattenEbene.AS_EbenenTyp.VonUnten
                 ' The Y sign is flipped into top-view orientation, the point is rotated, and the
                 ' result is flipped back.
@@ -527,6 +530,9 @@ Public Class AS_Bohrung
                 pNewY = Mathe.TransformBy(0, 0, -pVektorY, pVektorX, _Position.X, -_Position.Y)
                 _Position.X = pNewX
                 _Position.Y = -pNewY
+                pNewX = Mathe.TransformBy(0, 0, pVektorX, pVektorY, _WinkelVektor.X, -_WinkelVektor.Y)
+                pNewY = Mathe.TransformBy(0, 0, -pVektorY, pVektorX, _WinkelVektor.X, -_WinkelVektor.Y)
+                _WinkelVektor = New AS_Vector2d(pNewX, -pNewY)
         End Select
     End Sub
 
