@@ -272,7 +272,7 @@ Public Class AS_Circle3D
                 End If
                 ' The segment count scales with the swept angle. A 90° arc at 180 per full turn
                 ' gives CInt(0.25 * 180) = 45. CInt rounds halves to even.
-                linecount = CInt(((EndAngle - StartAngle) / 360.0) * linescount)
+                linecount = Math.Max(CInt(((EndAngle - StartAngle) / 360.0) * linescount), 1)
 
                 ' An even segment count puts a vertex exactly at the arc's midpoint, where
                 ' AddTo_glDrawLines sets a click mark via sectorfaktor = count / 2. Example: 45
@@ -358,8 +358,8 @@ Public Class AS_Circle3D
 
         Dim i As Integer
 
-        For i = 0 To cnt - 1
-            If i = 0 Then
+        For i = 1 To cnt
+            If i = 1 Then
                 BoundingBox.Begin(pointarray(i, 0), pointarray(i, 1), pointarray(i, 2))
             Else
                 BoundingBox.NextPoint(pointarray(i, 0), pointarray(i, 1), pointarray(i, 2), 0)
@@ -722,7 +722,7 @@ Public Class AS_Circle3D
         GetPoints3D(pointarray, pointcnt, pEbene, False)
 
         If pointcnt > 1 Then
-            For j As Integer = 0 To pointcnt - 2
+            For j As Integer = 1 To pointcnt - 1
 
                 ' Z is written as 0 for every exported line.
                 Call AS_Line3D.GetASData(pDataIndex, pData, AS_Line3D.AS_LineTyp.Linie, pointarray(j, 0), pointarray(j, 1), 0, _
