@@ -864,6 +864,7 @@ Public Class AS_ControlDesigner
           curr_Control_RadioButton.Size = New Size(pDeltaX, 18)
           curr_Control_RadioButton.Tag = pTag
           curr_Control_RadioButton.Name = "RadioButton" & Convert.ToString(pTag)
+          curr_Control_RadioButton.Visible = pIsVisible
 
           AddHandler curr_Control_RadioButton.CheckedChanged, AddressOf Me.HandleRadioCheckChanged
           pParentControls.Add(curr_Control_RadioButton)
@@ -1008,8 +1009,7 @@ Public Class AS_ControlDesigner
           ' HandleTextChanged and HandleKeyPress count.
           curr_Control_TextBox.Multiline = True
 
-          ' The staged items stay in _ComboItems after this and are seen by the next AddControls
-          ' call.
+          ' The staged items are cleared from _ComboItems after they are read here.
           Dim l As Integer
           For l = 0 To _ComboItems.Count - 1
             If _ComboItems(l) Is Nothing Then
@@ -1022,6 +1022,7 @@ Public Class AS_ControlDesigner
               End If
             End If
           Next
+          _ComboItems.Clear()
 
 
           curr_Control_TextBox.Size = New Size(pX, pY)
@@ -1251,6 +1252,7 @@ Public Class AS_ControlDesigner
       ' Painting uses e.Graphics, so the draw interface paints into the clip the Paint event
       ' supplies.
       _DrawInterface.EventHandler_ControlDesigner(AS_DrawInterface.AS_EventType.PanelPaint, curr_Control_Grouping.Tag, 0, 0, curr_Control_Grouping.Width, curr_Control_Grouping.Height, e.Graphics)
+      Gra.Dispose()
 
     End If
   End Sub
@@ -1592,11 +1594,12 @@ Public Class AS_ControlDesigner
         ControlType = oControlValues.Type
         e.DrawBackground()
 
+        Using oFont As New Font("Verdana", 8)
         Select Case ControlType
 
           Case AS_InputType.Color
 
-            e.Graphics.DrawString(CStr(e.Index + 1), New Font("Verdana", 8), New SolidBrush(Color.Black), e.Bounds.Left, e.Bounds.Top + 1)
+            e.Graphics.DrawString(CStr(e.Index + 1), oFont, Brushes.Black, e.Bounds.Left, e.Bounds.Top + 1)
 
             e.Graphics.DrawImage(_DrawInterface.FormMain.imlFarbe.Images(e.Index), e.Bounds.Left + 20, e.Bounds.Top + 0)
 
@@ -1607,23 +1610,24 @@ Public Class AS_ControlDesigner
             ' and item 0 prints a dash with image 16. Example with 18 images: ColorAll item 17
             ' prints 17 and draws image 16.
             If e.Index = 0 Then
-              e.Graphics.DrawString("-", New Font("Verdana", 8), New SolidBrush(Color.Black), e.Bounds.Left, e.Bounds.Top + 1)
+              e.Graphics.DrawString("-", oFont, Brushes.Black, e.Bounds.Left, e.Bounds.Top + 1)
               e.Graphics.DrawImage(_DrawInterface.FormMain.imlFarbe.Images(16), e.Bounds.Left + 20, e.Bounds.Top + 0)
             Else
 
-              e.Graphics.DrawString(CStr(e.Index), New Font("Verdana", 8), New SolidBrush(Color.Black), e.Bounds.Left, e.Bounds.Top + 1)
+              e.Graphics.DrawString(CStr(e.Index), oFont, Brushes.Black, e.Bounds.Left, e.Bounds.Top + 1)
               e.Graphics.DrawImage(_DrawInterface.FormMain.imlFarbe.Images(e.Index - 1), e.Bounds.Left + 20, e.Bounds.Top + 0)
             End If
 
           Case AS_InputType.LineWidth
-            e.Graphics.DrawString(CStr(e.Index + 1), New Font("Verdana", 8), New SolidBrush(Color.Black), e.Bounds.Left, e.Bounds.Top + 1)
+            e.Graphics.DrawString(CStr(e.Index + 1), oFont, Brushes.Black, e.Bounds.Left, e.Bounds.Top + 1)
             e.Graphics.DrawImage(_DrawInterface.FormMain.imlStrichStaerke.Images(e.Index), e.Bounds.Left + 20, e.Bounds.Top + 0)
 
           Case AS_InputType.LineType
-            e.Graphics.DrawString(CStr(e.Index + 1), New Font("Verdana", 8), New SolidBrush(Color.Black), e.Bounds.Left, e.Bounds.Top + 1)
+            e.Graphics.DrawString(CStr(e.Index + 1), oFont, Brushes.Black, e.Bounds.Left, e.Bounds.Top + 1)
             e.Graphics.DrawImage(_DrawInterface.FormMain.imlStrichArt.Images(e.Index), e.Bounds.Left + 20, e.Bounds.Top + 0)
 
         End Select
+        End Using
 
 
       End If
