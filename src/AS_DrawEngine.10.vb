@@ -587,13 +587,13 @@ Partial Public Class AS_DrawEngine
 
       Dim factor As Double = 1.0
 
-      Dim movex As Double = 0.3 * currVektorX2 * factor
-      Dim movey As Double = 0.5 * currVektorX2 * factor
       ' Only text scales strictly between 0.1 and 10 change the height factor; any other value
       ' keeps 1.0.
       If currText.scale > 0.1 AndAlso currText.scale < 10 Then
         factor = currText.scale
       End If
+      Dim movex As Double = 0.3 * currVektorX2 * factor
+      Dim movey As Double = 0.5 * currVektorX2 * factor
 
       Dim dxfTextAngle As Double = currText.rotation
       relAngle = dxfTextAngle
@@ -824,6 +824,7 @@ Partial Public Class AS_DrawEngine
     If Math.Abs(currLine.vektorX) < AS_Static.IdentischToleranz AndAlso Math.Abs(currLine.vektorY) < AS_Static.IdentischToleranz Then
       If currLine.vektorZ < -AS_Static.IdentischToleranz Then
         line1x = -line1x
+        line2x = -line2x
       End If
     End If
 
