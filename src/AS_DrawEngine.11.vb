@@ -542,7 +542,7 @@ Partial Public Class AS_DrawEngine
             End If
 
         End If
-        DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, circleEntity.Point1.X, circleEntity.Point1.Y, circleEntity.Point1.Z, l_x, l_y, l_z)
+        DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, l_mx, l_my, l_mz, l_x, l_y, l_z)
         ' As with arcs, the radius goes through the planes as an X-direction vector without block
         ' base points, and only the X component is kept.
         DXF_TransformVektor(pEbenen, pCurrEbeneCount, circleEntity.radius, 0, 0, l_radius, l_ry, l_rz)
@@ -564,7 +564,7 @@ Partial Public Class AS_DrawEngine
                 ' GraphicProperties is a member handed to the AS_Circle3D constructor, so all of
                 ' its fields must be set before New.
                 GraphicProperties.Geschoss = 1
-                GraphicProperties.LineQbColor = 0
+                GraphicProperties.LineQbColor = l_color
                 GraphicProperties.LineWidth = 1
                 GraphicProperties.LineStiple = 1
                 GraphicProperties.LayerID = circleEntity.layer.layerTableIndex + DxfLayerStartIndex
