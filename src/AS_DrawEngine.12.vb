@@ -396,9 +396,9 @@ Partial Public Class AS_DrawEngine
                                         ' edge instead of throwing.
                                         If ik < tmpDXFPolyine.Entities.Count AndAlso ij < tmpDXFPolyine.Entities.Count Then
                                             Dim vertex1 As AS_Dxf_Import.DXFCustomVertex = CType(tmpDXFPolyine.Entities.Item(ik), AS_Dxf_Import.DXFCustomVertex)
-                                            DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, vertex1.point.X, vertex1.point.Y, 0, xVal1, yVal1, zVal1)
+                                            DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, vertex1.point.X, vertex1.point.Y, vertex1.point.Z, xVal1, yVal1, zVal1)
                                             Dim vertex2 As AS_Dxf_Import.DXFCustomVertex = CType(tmpDXFPolyine.Entities.Item(ij), AS_Dxf_Import.DXFCustomVertex)
-                                            DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, vertex2.point.X, vertex2.point.Y, 0, xVal2, yVal2, zVal2)
+                                            DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, vertex2.point.X, vertex2.point.Y, vertex2.point.Z, xVal2, yVal2, zVal2)
                                             Dim neueLinie As New AS_Line3D(xVal1, yVal1, zVal1, xVal2, yVal2, zVal2, ebeneIndex, farbe, gewicht, stil, isVisible, aktivfarbe, False, ModelSpace.CurrID)
                                             ModelSpace.AddEntity(ModelSpace.CurrID, neueLinie, neueLinie.BoundingBox, _FileSaveIsDirty)
                                         End If
@@ -472,8 +472,8 @@ Partial Public Class AS_DrawEngine
                             Dim tmpVertext As AS_Dxf_Import.DXFCustomVertex = CType(tmpDXFPolyine.Entities.Item(x), AS_Dxf_Import.DXFCustomVertex)
                             DXF_TransformPoint(pEbenen, pBlockBegins, pCurrEbeneCount, tmpVertext.point.X, tmpVertext.point.Y, tmpVertext.point.Z, xVal1, yVal1, zVal1)
 
-                            xTmpVektor = Mathe.TransformBy(_CurrKreuzCoord.Origin, _CurrKreuzCoord.VektorX, xVal1, yVal1, zVal1)
-                            yTmpVektor = Mathe.TransformBy(_CurrKreuzCoord.Origin, _CurrKreuzCoord.VektorY, xVal1, yVal1, zVal1)
+                            xTmpVektor = Mathe.TransformBy(tmpKreuzKoord.Origin, tmpKreuzKoord.VektorX, xVal1, yVal1, zVal1)
+                            yTmpVektor = Mathe.TransformBy(tmpKreuzKoord.Origin, tmpKreuzKoord.VektorY, xVal1, yVal1, zVal1)
                             tmpPolyline.Add(New AS_BisetKnot(xTmpVektor, yTmpVektor, 0, farbe, AS_BisetKnot.AS_BisetKnotType.Knick_Point), False)
                         Next
 
