@@ -76,7 +76,7 @@ Partial Public Class AS_DrawEngine
             Case 22
                 DXFSetQbColor = QbColor.DarkRed
             Case 23
-                DXFSetQbColor = 23
+                DXFSetQbColor = QbColor.Gray
             Case 24
                 DXFSetQbColor = QbColor.DarkRed
             Case 25
