@@ -194,7 +194,7 @@ Partial Public Class AS_DrawEngine
         Dim Faktor As Double = 1
         ' A leading 253, 1, 1 record triple is skipped by starting at record 4. Otherwise
         ' processing starts at record 1.
-        If F1_KapitelMax >= 3 AndAlso F1Copy(1).Kenn = 253 And F1Copy(2).Kenn = 1 And F1Copy(3).Kenn = 1 Then
+        If F1_KapitelMax >= 3 AndAlso F1Copy(1).Kenn = 253 AndAlso F1Copy(2).Kenn = 1 AndAlso F1Copy(3).Kenn = 1 Then
             Faktor = 4
         End If
 
@@ -210,7 +210,7 @@ Partial Public Class AS_DrawEngine
                     ' hidden.
                     If F1Copy(CInt(i_FM)).Sicht > -3 Then
                         ' Keeps i_FM + 2, the third record of the group, inside the array.
-                        If i_FM < F1_KapitelMax - 2 Then
+                        If i_FM <= F1_KapitelMax - 2 Then
                             ' A 145 record is drawn only when a 146 record follows it. The three
                             ' records i_FM to i_FM + 2 then form one biset polyline.
                             If F1Copy(CInt(i_FM + 1)).Kenn = 146 Then
@@ -264,7 +264,7 @@ Partial Public Class AS_DrawEngine
                                 AS_FunktionsManger.GraphicProperties.LineWidth = Breite_Index
                                 AS_FunktionsManger.GraphicProperties.LineStiple = Symbol_Index
                                 AS_FunktionsManger.GraphicProperties.LayerID = CInt(Fix(F1Copy(CInt(i_FM)).Layer / 1000))
-                                AS_FunktionsManger.GraphicProperties.IsVisible = Visible_Idex
+                                AS_FunktionsManger.GraphicProperties.IsVisible = (F1Copy(CInt(i_FM)).Sicht <> 0)
                                 Dim BS As New AS_BisetPolyline3D(ModelSpace.CurrID, 0, 0, 0, P0, P2, P3, P1, AS_FunktionsManger.GraphicProperties, CS, Flag_StartSegment = False)
                                 If F1Copy(CInt(i_FM)).Sicht = 0 Then AS_ModelSpace.Entities(ModelSpace.CurrID).IsVisible = False
                                 ModelSpace.AddEntity(ModelSpace.CurrID, BS, BS.BoundingBox, _FileSaveIsDirty)
@@ -467,12 +467,12 @@ Partial Public Class AS_DrawEngine
 
                                 Forder_Kernel_Temp(2).Kenn = 3
                                 Forder_Kernel_Temp(2).Sicht = CInt(ExportObjektP.IsVisBauGr)
-                                ExportObjektP.TextureIndex = Forder_Kernel_Temp(2).Nr11
-                                ExportObjektP.Red = CByte(Forder_Kernel_Temp(2).Farb)
-                                ExportObjektP.Green = CByte(Forder_Kernel_Temp(2).Layer)
-                                ExportObjektP.Blue = CByte(Forder_Kernel_Temp(2).St_art)
-                                ExportObjektP.Alpha = CByte(Forder_Kernel_Temp(2).X1)
-                                ExportObjektP.CncTyp = CByte(Forder_Kernel_Temp(2).Y1)
+                                Forder_Kernel_Temp(2).Nr11 = ExportObjektP.TextureIndex
+                                Forder_Kernel_Temp(2).Farb = CInt(ExportObjektP.Red)
+                                Forder_Kernel_Temp(2).Layer = CInt(ExportObjektP.Green)
+                                Forder_Kernel_Temp(2).St_art = CInt(ExportObjektP.Blue)
+                                Forder_Kernel_Temp(2).X1 = CSng(ExportObjektP.Alpha)
+                                Forder_Kernel_Temp(2).Y1 = CSng(ExportObjektP.CncTyp)
                                 Dim idx As Integer = 2
 
 
