@@ -819,6 +819,7 @@ Partial Public Class AS_DrawEngine
                     writer.Write(byteArr, 0, lCountElementBytes)
 
                 Next
+                Return True
             End Using
 
         Catch
