@@ -336,9 +336,9 @@ Partial Public Class AS_DrawEngine
 												pWinkelZO = Mathe.GetAngle(0, 0, pX, pY)
 
 												' Arccos needs the offset-to-radius ratio to be at
-												' most 1. The 0.01 margin keeps it below 1. Inside
-												' that radius the mouse point is used unshifted.
-												If pRadius > pDiagonalAbstand + 0.01 Then
+												' most 1 in size. The 0.01 margin keeps it below 1.
+												' Inside that radius the mouse point is used unshifted.
+												If pRadius > Math.Abs(pDiagonalAbstand) + 0.01 Then
 													Dim pWinkelZY As Double
 
 													Dim pWinkelZO90 As Double
