@@ -542,7 +542,7 @@ Partial Public Class AS_DrawEngine
                     mTokem = AS_glToken.Zeichenkreis0_R
                 End If
             Case AS_glToken.Zeichenkreis1
-                _AngleCurr = _AngleCurr + 90
+                _AngleCurr = _Angle + 90
                 _LeftRight = 1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis1
@@ -552,7 +552,7 @@ Partial Public Class AS_DrawEngine
                     mTokem = AS_glToken.Zeichenkreis0_L
                 End If
             Case AS_glToken.Zeichenkreis1_R
-                _AngleCurr = _AngleCurr + 90
+                _AngleCurr = _Angle + 90
                 _LeftRight = -1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis1
@@ -562,7 +562,7 @@ Partial Public Class AS_DrawEngine
                     mTokem = AS_glToken.Zeichenkreis0_R
                 End If
             Case AS_glToken.Zeichenkreis2
-                _AngleCurr = _AngleCurr + 180
+                _AngleCurr = _Angle + 180
                 _LeftRight = 1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis2
@@ -572,7 +572,7 @@ Partial Public Class AS_DrawEngine
                     mTokem = AS_glToken.Zeichenkreis0_L
                 End If
             Case AS_glToken.Zeichenkreis2_R
-                _AngleCurr = _AngleCurr + 180
+                _AngleCurr = _Angle + 180
                 _LeftRight = -1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis2
@@ -583,7 +583,7 @@ Partial Public Class AS_DrawEngine
                 End If
 
             Case AS_glToken.Zeichenkreis3
-                _AngleCurr = _AngleCurr + 270
+                _AngleCurr = _Angle + 270
                 _LeftRight = 1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis3
@@ -593,7 +593,7 @@ Partial Public Class AS_DrawEngine
                     mTokem = AS_glToken.Zeichenkreis0_L
                 End If
             Case AS_glToken.Zeichenkreis3_R
-                _AngleCurr = _AngleCurr + 270
+                _AngleCurr = _Angle + 270
                 _LeftRight = -1
                 If (mHightlight) Then
                     HighLightedToken = AS_glToken.Zeichenkreis3
