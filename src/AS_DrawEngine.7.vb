@@ -341,8 +341,8 @@ Partial Public Class AS_DrawEngine
 
         AS_FunktionsManger.GraphicProperties.Geschoss = _CurrGeschossIndex
         AS_FunktionsManger.GraphicProperties.LineQbColor = AS_FunktionsManger.TextProperties.Graphics.LineQbColor
-        AS_FunktionsManger.GraphicProperties.LineWidth = AS_FunktionsManger.KreisProperties.Graphics.LineWidth
-        AS_FunktionsManger.GraphicProperties.LineStiple = AS_FunktionsManger.KreisProperties.Graphics.LineStiple
+        AS_FunktionsManger.GraphicProperties.LineWidth = AS_FunktionsManger.TextProperties.Graphics.LineWidth
+        AS_FunktionsManger.GraphicProperties.LineStiple = AS_FunktionsManger.TextProperties.Graphics.LineStiple
         AS_FunktionsManger.GraphicProperties.LayerID = ModelSpace.AktiveLayerID
         AS_FunktionsManger.GraphicProperties.IsVisible = True
 
