@@ -818,9 +818,11 @@ Partial Public Class AS_DrawEngine
                                 ' one, skipping 260 continuations. Any other Kenn ends the search
                                 ' and leaves that line empty.
                                 If txz < sData(ix).Wnkl Then
+                                    Dim lineIndex As Integer = -1
                                     For ii As Integer = RecordIndex + 1 To myRecordCount - 1
                                         If sData(ii).Kenn = 259 Then
                                             RecordIndex = ii
+                                            lineIndex = ii
                                             Exit For
                                         ElseIf sData(ii).Kenn = 260 Then
                                             'OK! Nächster Opt-Record
@@ -829,8 +831,8 @@ Partial Public Class AS_DrawEngine
                                             Exit For
                                         End If
                                     Next
-                                    If RecordIndex > -1 AndAlso mySaveADR.ContainsKey(RecordIndex) Then
-                                        myTextLines(txz) = CStr(mySaveADR(RecordIndex))
+                                    If lineIndex > -1 AndAlso mySaveADR.ContainsKey(lineIndex) Then
+                                        myTextLines(txz) = CStr(mySaveADR(lineIndex))
                                     Else
                                         myTextLines(txz) = vbNullString
                                     End If
