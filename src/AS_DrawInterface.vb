@@ -249,12 +249,12 @@ Public Class AS_DrawInterface
             If pResult = 1 Then
                 _DrawEngine.Begin(False)
                 AS_FunktionsManger.GraficDisplayHasStarted = True
-                Update(True, False, False, True)
+                Update(True, False, True, True)
 
             ElseIf pResult = 2 Then
 
                 BeginFunktion(True)
-                Update(True, False, True, True)
+                Update(True, False, False, True)
 
             Else
                 Update(False, pUpdateFunctionForm, pDrawIsNeeded, pModelNeedsUpdate)
@@ -342,6 +342,9 @@ Public Class AS_DrawInterface
 
         If pShowForm Then
             ' A new dialog is created on every call and replaces the reference held in _frmDXF.
+            If _frmDXF IsNot Nothing AndAlso _frmDXF.Visible Then
+                _frmDXF.Close()
+            End If
             _frmDXF = New frmDXF
             Dim tmpDesktopLocation As Point = _frmMain.DesktopLocation
             Dim tmpX As Double = tmpDesktopLocation.X
@@ -606,8 +609,11 @@ Public Class AS_DrawInterface
 
                 _frmMain.splFunction2.Panel1Collapsed = True
 
-                ' A new element panel is created on each visit. The previous instance was only
-                ' hidden above.
+                ' A new element panel is created on each visit. The previous instance is disposed
+                ' here.
+                If _uscElement IsNot Nothing Then
+                    _uscElement.Dispose()
+                End If
                 _uscElement = New uscElement(Me)
                 _uscElement.Dock = DockStyle.Fill
 
@@ -677,6 +683,9 @@ Public Class AS_DrawInterface
 
                     Case AS_FunktionsManger.AS_Funktion.Element
                         _frmMain.splMenue.Panel1Collapsed = True
+                        If _uscElement IsNot Nothing Then
+                            _uscElement.Dispose()
+                        End If
                         _uscElement = New uscElement(Me)
                         _uscElement.Dock = DockStyle.Fill
 
@@ -853,7 +862,7 @@ Public Class AS_DrawInterface
         Else
             _uscDrawing.tooSeparatorDraw.Visible = False
             _uscDrawing.tooWinkel.Visible = False
-            _uscDrawing.tooSeparatorVerschieben.Visible = True
+            _uscDrawing.tooSeparatorVerschieben.Visible = False
             _uscDrawing.tooVerschieben.Visible = False
             _uscDrawing.tooVerbinden.Visible = False
             _uscDrawing.tooFrei.Visible = False
