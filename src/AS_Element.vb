@@ -604,7 +604,7 @@ Module AS_Element
 
             For i = lLoopStart To lLoopEnd
                 ' *** Same Element-Typ ?
-                If (AS_ModelSpace.Entities(i).EntityTyp = AS_ModelSpace.Entities(pID).EntityTyp) AndAlso (Not i = pID) Then
+                If (AS_ModelSpace.Entities(i).EntityTyp = AS_ModelSpace.Entities(pID).EntityTyp) AndAlso (Not i = pID) AndAlso AS_ModelSpace.Entities(i).IsVisible Then
                     lSelection = True
                     ' *** Optional: Same Color ?
                     If AS_FunktionsManger.ElementProperties.NurMarkierFarbe > 0 Then
@@ -724,6 +724,7 @@ Module AS_Element
 
                     pDrawEngine.ModelSpace.UpdateModel(False)
 
+                    pDrawEngine.ModelSpace.SelectionFirstID = -1
                     AS_FunktionsManger.ElementProperties.EntityIsSelected = False
 
                     pUpdateFunctionForm = True
