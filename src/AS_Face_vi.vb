@@ -495,7 +495,8 @@ Public Class AS_Face_vi
         Dim lVertex As Vertex
         Dim lOrigX As Double = 0.0, lOrigY As Double = 0.0, lOrigZ As Double = 0.0
         Dim lX As Double = 0.0, lY As Double = 0.0, lZ As Double = 0.0
-        Clone._Normal = _Normal
+        Clone._Normal.OrigX = _Normal.OrigX : Clone._Normal.OrigY = _Normal.OrigY : Clone._Normal.OrigZ = _Normal.OrigZ
+        Clone._Normal.X = _Normal.X : Clone._Normal.Y = _Normal.Y : Clone._Normal.Z = _Normal.Z
         _CurrPolygon = _Polygon0
         For lPolygonCounter As Integer = 0 To _Count - 1
             If lPolygonCounter > 0 Then
@@ -1143,7 +1144,7 @@ Public Class AS_Face_vi
                                 If lPX > lLeft AndAlso lPX <= lRight Then
                                     lSchnittPunktY = 0.0
                                     If Math.Abs(lX1 - lX2) < IdentischToleranz Then
-                                        lSchnittPunktY = (lX1 + lX2) / 2.0
+                                        lSchnittPunktY = (lY1 + lY2) / 2.0
                                     Else
                                         lSchnittPunktY = lY1 + (lY2 - lY1) * (lPX - lX1) / (lX2 - lX1)
                                     End If
@@ -1994,6 +1995,7 @@ Public Class AS_Face_vi
         If pFace Is pFace0 Then
             If pFace.NextInSelFaceList Is Nothing Then
                 pFace0.PrevInSelFaceList = Nothing
+                pFace0 = Nothing
             Else
                 pFace.NextInSelFaceList.PrevInSelFaceList = pFace0.PrevInSelFaceList
                 pFace0 = pFace.NextInSelFaceList
@@ -2001,6 +2003,7 @@ Public Class AS_Face_vi
         Else
             lLastFace = pFace0.PrevInSelFaceList
             If pFace Is lLastFace Then
+                lLastFace.PrevInSelFaceList.NextInSelFaceList = Nothing
                 pFace0.PrevInSelFaceList = lLastFace.PrevInSelFaceList
             Else
                 pFace.PrevInSelFaceList.NextInSelFaceList = pFace.NextInSelFaceList
@@ -3022,6 +3025,7 @@ Public Class AS_Face_vi
                 lInsertBoolJoint = lPrevBoolJoint.OrigNext
                 If pX < lPrevBoolJoint.X Then
                     lInsertBoolJoint.Cange(lPrevBoolJoint.X, lPrevBoolJoint.DirectionIsStartToEnd, lPrevBoolJoint.Vertex, lPrevBoolJoint.PairJoint)
+                    If Not lPrevBoolJoint.PairJoint Is Nothing Then lPrevBoolJoint.PairJoint.PairJoint = lInsertBoolJoint
                     lPrevBoolJoint.Cange(pX, pDirectionIsStartToEnd, pVertex, Nothing)
                     lPolyJoint = lPrevBoolJoint
                     If lPrevBoolJoint Is pFirstJoint Then
@@ -3226,7 +3230,7 @@ Public Class AS_Face_vi
         lHolepolygons = New ArrayList
         _CurrPolygon = _Polygon0
         For lPolygonCounter As Integer = 0 To _Count - 1
-            If _CurrPolygon.Count > 3 Then
+            If _CurrPolygon.Count > 2 Then
                 ' AS_SortArea is a structure. Assigning Nothing resets all its fields, and values
                 ' read from the ArrayLists are copies, so changes to lHoleArea reach a list only
                 ' through the Item assignments.
