@@ -337,12 +337,7 @@ Public Class AS_FraesLinie
     End Sub
 
     Public Sub New(ByVal pPolyline As AS_BisetPolyline, ByVal pBreite As Double, ByVal pWinkelVektor As AS_Vector2d, ByVal pTiefe As Double, ByVal pNeigung As Double, ByVal pEbene As AS_PlattenEbene, ByVal pKorrektur As AS_Korrektur, ByVal pRundungsRadius As Double, ByVal pFaseHeight As Double, ByVal pProfilHeight As Double, ByVal pProfilHeightOffset As Double, ByVal pProfilWidth As Double, ByVal pProfilWidthOffset As Double, ByVal pFraeslineType As AS_FraeslineType, ByVal pOffsetX As Double, ByVal pOffsetY As Double, ByVal pToolIndex As Double, ByVal pIsFromBottom As Boolean, ByVal pEinfahrtTyp As EintauchTyp, ByVal pAusfahrtTyp As EintauchTyp, ByVal pPriority As Integer, ByVal pPosition As AS_Point2d)
-        ' Knots 0 to 3 get the inclinations 20, 30, 40 and 50 before the polyline is stored.
-        ' IsKnotsGeneigt is read after that.
-        pPolyline.SetKnotNeigung(0, 20)
-        pPolyline.SetKnotNeigung(1, 30)
-        pPolyline.SetKnotNeigung(2, 40)
-        pPolyline.SetKnotNeigung(3, 50)
+        ' IsKnotsGeneigt is read after the polyline is stored.
         Polyline = pPolyline
         _IsKnotsGeneigt = Polyline.IsKnotsGeneigt()
         _Breite = pBreite
@@ -575,6 +570,7 @@ Public Class AS_FraesLinie
         End Select
         pData(dataIndex).Nr1_spnr = _FraeslineType
         pData(dataIndex).Layer = _ToolIndex
+        pData(dataIndex).Farb = _Priority
         Dim lEinfahrtTyp As Double = 0
         Dim lAusfahrtTyp As Double = 0
         Select Case _EinfahrTyp
