@@ -754,14 +754,22 @@ Public Class AS_FunktionsManger
                         If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > tolerListancza) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, plane_x, plane_y, plane_z, 0.0#) Then
                             If combination = 0 Then
                                 combination = 1
+                                x = plane_x
+                                y = plane_y
+                                z = plane_z
                                 MessenProperties.ResultP2 = lineP1
                             Else
                                 combination = 3
                                 MessenProperties.ResultP2 = lineP1
                             End If
                         Else
-                            combination = 0
-                            MessenProperties.ResultP2 = New AS_Point3d((lineP1.X + lineP2.X) / 2, (lineP1.Y + lineP2.Y) / 2, (lineP1.Z + lineP2.Z) / 2)
+                            If combination = 1 Then
+                                MessenProperties.ResultP2 = MessenProperties.ResultP1
+                                MessenProperties.ResultP1 = New AS_Point3d((lineP1.X + lineP2.X) / 2, (lineP1.Y + lineP2.Y) / 2, (lineP1.Z + lineP2.Z) / 2)
+                            Else
+                                combination = 0
+                                MessenProperties.ResultP2 = New AS_Point3d((lineP1.X + lineP2.X) / 2, (lineP1.Y + lineP2.Y) / 2, (lineP1.Z + lineP2.Z) / 2)
+                            End If
                         End If
                     Case AS_MessP_Type.Plane
                         If combination = 0 Then
