@@ -849,7 +849,7 @@ Public Class AS_ModelSpace
                                 If Not EqualValues(Entities(i).IsVisible, -1) Then
                                     Entities(i).IsVisible = True
                                     AS_DrawEngine.glDrawLines_ListEnabled(Entities(i).glListIndex) = True
-                                    Zurueck_AddStepDataAdd(0, i, AS_ZurueckDataType.Change, -1, -1)
+                                    Zurueck_AddStepDataAdd(0, i, AS_ZurueckDataType.Change, 0, -1)
                                 End If
                             End If
                         End If
@@ -864,7 +864,7 @@ Public Class AS_ModelSpace
                             If Not EqualValues(Entities(i).IsVisible, -1) Then
                                 Entities(i).IsVisible = True
                                 AS_DrawEngine.glDrawLines_ListEnabled(Entities(i).glListIndex) = True
-                                Zurueck_AddStepDataAdd(0, i, AS_ZurueckDataType.Change, -1, -1)
+                                Zurueck_AddStepDataAdd(0, i, AS_ZurueckDataType.Change, 0, -1)
                             End If
                         End If
                     End If
@@ -1016,7 +1016,7 @@ Public Class AS_ModelSpace
         _Zurueck_Daten.Add(newData)
     End Sub
     Public Sub Zurueck_StepNext()
-        If _Zurueck_CurrDaten.Count > 0 Then
+        If _Zurueck_CurrDatenIndex > -1 Then
             Dim ftempStepProp As New AS_Zurueck_StepProp
             Dim dummyStepProp As New AS_Zurueck_StepProp
             Zurueck_AddStep(ftempStepProp, dummyStepProp)
@@ -1041,9 +1041,10 @@ Public Class AS_ModelSpace
             _Zurueck_Steps.RemoveRange(_Zurueck_CurrStepIndex + 1, _Zurueck_Steps.Count - _Zurueck_CurrStepIndex - 1)
         End If
         newStep.StartIndex = _Zurueck_Daten.Count
-        newStep.EndIndex = _Zurueck_Daten.Count + _Zurueck_CurrDaten.Count
+        newStep.EndIndex = _Zurueck_Daten.Count + _Zurueck_CurrDatenIndex + If(_Zurueck_CurrDatenRepeat > 0, 1, 0)
         _Zurueck_Steps.Add(newStep)
         _Zurueck_CurrStepIndex = _Zurueck_Steps.Count - 1
+        _StepIndex = _Zurueck_CurrStepIndex
 
         ' A run still open at the end of the step gets its Repeat record now. Resetting the index
         ' to -1 afterwards keeps the next step's first record from merging with this one.
@@ -1055,6 +1056,10 @@ Public Class AS_ModelSpace
             _Zurueck_CurrDaten(_Zurueck_CurrDatenIndex).Value = 0
             _Zurueck_CurrDaten(_Zurueck_CurrDatenIndex).ValueNext = 0
         End If
+
+        For i As Integer = 0 To _Zurueck_CurrDatenIndex
+            _Zurueck_Daten.Add(_Zurueck_CurrDaten(i))
+        Next
 
         _Zurueck_CurrDatenRepeat = 0
         _Zurueck_CurrDatenIndex = -1
