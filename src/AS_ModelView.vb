@@ -477,7 +477,7 @@ Public Class AS_ModelView
                     ' not added and have no lines.
                     AS_ModelSpace.Entities(i).glListIndex = AS_DrawEngine.glDrawLines_ListStartsCount - 1
                 Next
-                If AS_DrawEngine.glDrawLines_ListStartsCount > AS_DrawEngine.glDrawLines_ListStartsDimCount - 10 Then
+                If AS_DrawEngine.glDrawLines_ListStartsCount >= AS_DrawEngine.glDrawLines_ListStartsDimCount - 10 Then
                     AS_DrawEngine.glDrawLines_ListStartsDimCount = AS_DrawEngine.glDrawLines_ListStartsCount + 100
                     ReDim AS_DrawEngine.glDrawLines_ListStarts(AS_DrawEngine.glDrawLines_ListStartsDimCount)
                     ReDim AS_DrawEngine.glDrawLines_ListEnabled(AS_DrawEngine.glDrawLines_ListStartsDimCount)
@@ -2216,7 +2216,7 @@ Public Class AS_ModelView
             _Fonts.Add(_FontPreviewName, _FontPreview)
             _FontPreviewName = ""
             _FontPreview = Nothing
-            Return _Fonts.Count - 1
+            Return _Fonts.IndexOfKey(pFontName & tmpBold)
         End If
 
         Dim tmpFont As System.Drawing.Font
@@ -2252,7 +2252,7 @@ Public Class AS_ModelView
 
                     ' add new font:
                     FontsAdd(pFontName & tmpBold, tmpFont)
-                    Return _Fonts.Count - 1
+                    Return _Fonts.IndexOfKey(pFontName & tmpBold)
                 End If
             End If
         Next
