@@ -286,7 +286,7 @@ Public Class AS_Object3D
     ''' Entity attributes are read from AS_ModelSpace.Entities(ID), so ID must index an existing
     ''' entry.
     ''' </summary>
-    Public Sub GetPropertiesEx(ByRef pProp As AS_Panel.AS_ExportObjectProperties, ByVal pDescription As String)
+    Public Sub GetPropertiesEx(ByRef pProp As AS_Panel.AS_ExportObjectProperties, ByRef pDescription As String)
 
         pProp.Geschoss = AS_ModelSpace.Entities(ID).Geschoss
         pProp.Layer = AS_ModelSpace.Entities(ID).Layer
