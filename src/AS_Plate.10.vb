@@ -579,7 +579,7 @@ Partial Public Class AS_Plate
                                     mZNeu = pBearbeitung.Width / 2
                                 End If
                                 mEbene.SetMitteUnten(mNewMitte, pBearbeitung.FromBottom)
-                                mRecht = New AS_RechteckTasche(New AS_Point2d(0, -mZ), New AS_Vector2d(1, 0), mLängeT, pBearbeitung.Width, pBearbeitung.Depth, 90, False, mEbene, mKorrektur, pBearbeitung.Priority)
+                                mRecht = New AS_RechteckTasche(New AS_Point2d(0, -mZ), New AS_Vector2d(1, 0), mLängeT, pBearbeitung.Width, mTiefe, 90, False, mEbene, mKorrektur, pBearbeitung.Priority)
                                 mRecht.SetOffsetZ(mZNeu)
                                 If pIsPreView = True Then
                                     preViewTaschen.Add(mRecht)
