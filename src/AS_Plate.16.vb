@@ -147,7 +147,7 @@ Partial Public Class AS_Plate
                     If tmpLine2.HasResultLineStartPoint = False OrElse tIsEntfernt Then
                         tmpLine2.ResultLineStartX = tmpPoint2.X + (tmpLine2.Offset * tmpPoint2.NvY)
                         tmpLine2.ResultLineStartY = tmpPoint2.Y + (tmpLine2.Offset * -tmpPoint2.NvX)
-                        tmpLine2.ResultLineStartIndex = tmpLine.StartIndex + 1
+                        tmpLine2.ResultLineStartIndex = tmpLine2.StartIndex + 1
                         tmpLine.ResultLineStartLength = 0.0R
                     End If
 
