@@ -192,7 +192,7 @@ Partial Public Class AS_Plate
             Dim xFace0 As AS_Face_vi = CType(xFaces(xFaces.Count - 1), AS_Face_vi)
             Dim xNormalenIndex0 As Integer = 0
             Dim xNormalenIndex1 As Integer = 2
-            For i As Integer = 1 To xFaces.Count - 1
+            For i As Integer = 0 To xFaces.Count - 1
                 Dim xFace1 As AS_Face_vi = CType(xFaces(i), AS_Face_vi)
                 xFace1.CheckRoundedEdges(xFace0, xNormalenIndex0, xNormalenIndex1)
                 xFace0 = xFace1
