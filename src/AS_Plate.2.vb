@@ -442,6 +442,7 @@ Partial Public Class AS_Plate
             pKoo = GetKoordinatenRechteckTasche(pTasche)
 
             'nur obere und untere Flächen ans Cnc schicken
+            pCnc = False
             Select Case pTasche.GetFalzType
                 ' These four types go to the CNC with the top export and the next four with the
                 ' bottom export. For them the plane's CncEnabled is not consulted.
