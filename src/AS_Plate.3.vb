@@ -546,6 +546,7 @@ Partial Public Class AS_Plate
             start = pDataIndex
         Next
 
+        Return True
     End Function
 
     Public Function Save_Data(ByRef pDataIndex As Integer, pDescription As String, ByRef pData() As AS_SaveData) As Boolean
@@ -660,6 +661,7 @@ Partial Public Class AS_Plate
             start = pDataIndex
         Next
 
+        Return True
     End Function
 
 End Class
