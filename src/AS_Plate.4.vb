@@ -453,7 +453,7 @@ End Function
             Case AS_PlattenEbene.AS_EbenenTyp.Unten
                 Dim lStartPoint As New AS_Point3d(0, 0, -Me._Staerke)
 
-                lKoordinaten = New AS_CoordinatenSystem(New AS_Point3d(0, 0, 0), _
+                lKoordinaten = New AS_CoordinatenSystem(lStartPoint, _
                                                         New AS_Vector3d(1, 0, 0), _
                                                         New AS_Vector3d(0, -1, 0))
 
@@ -472,7 +472,7 @@ End Function
 
                 ' If GetNormalVektor does not return 0, the X axis stays (0,0,1).
                 If Mathe.GetNormalVektor(lPVX, lPVY, lPVZ, _
-                                         Me.Koordinaten.VektorZ.X, Me.Koordinaten.VektorZ.Y, Me.Koordinaten.VektorZ.Z, _
+                                         0, 0, 1, _
                                          0, 0, 0, _
                                          lResX, lResY, lResZ, AS_Static.IdentischToleranz) = 0 Then
                     lTempVektor = New AS_Vector3d(lResX, lResY, lResZ)
@@ -575,7 +575,7 @@ End Function
 
         Dim lKoordinaten As New AS_CoordinatenSystem
 
-        ' Only Oben, Unten and Rechts are handled. Any other type returns the default-constructed
+        ' Only Oben, Unten, Rechts, Links and Vorne are handled. Any other type returns the default-constructed
         ' system, which is then offset by pPosition.
         Select Case pEbene.Typ
 
@@ -595,7 +595,7 @@ End Function
                 Dim lTempVektor As New AS_Vector3d(-Me.Koordinaten.VektorY.X, -Me.Koordinaten.VektorY.Y, -Me.Koordinaten.VektorY.Z)
                 lKoordinaten = New AS_CoordinatenSystem(lStartPoint, Me.Koordinaten.VektorX, lTempVektor)
 
-            Case AS_PlattenEbene.AS_EbenenTyp.Rechts
+            Case AS_PlattenEbene.AS_EbenenTyp.Rechts, AS_PlattenEbene.AS_EbenenTyp.Links, AS_PlattenEbene.AS_EbenenTyp.Vorne
                 '13.05.2007 Koordinaten ab hier neu berechnen
                 'Lokale Koord. in Weltkoord umrechnen
 
