@@ -81,7 +81,7 @@ Partial Public Class AS_Plate
                     If Not nextRundung.HasResultLineStartPoint OrElse pruefOn Then
                         nextRundung.ResultLineStartX = nullResultLineStartPoint.X + nextRundung.Offset * nullResultLineStartPoint.NvY
                         nextRundung.ResultLineStartY = nullResultLineStartPoint.Y + nextRundung.Offset * -nullResultLineStartPoint.NvX
-                        nextRundung.ResultLineStartIndex = curRundung.StartIndex + 1
+                        nextRundung.ResultLineStartIndex = nextRundung.StartIndex + 1
                         curRundung.ResultLineStartLength = 0
                     End If
                 Else
