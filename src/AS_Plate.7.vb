@@ -452,7 +452,7 @@ Partial Public Class AS_Plate
                             xFraesTyp = AS_FraesLinie.AS_FraeslineType.Profil_Unten
                     End Select
                     xFraesLinie = New AS_FraesLinie( _
-                       xBisetPolyline, xBeaberbeitung.Width, xVektorzpoint, xBeaberbeitung.Depth, 0, xEbene, xFraesKorrektur, _
+                       xBisetPolyline, xBeaberbeitung.Width, xVektorzpoint, xTiefe, 0, xEbene, xFraesKorrektur, _
                        xBeaberbeitung.Diameter / 2, xBeaberbeitung.Depth2, xBeaberbeitung.Depth2, xBeaberbeitung.Diameter2, xBeaberbeitung.Width, xBeaberbeitung.Length, _
                        xFraesTyp, xBeaberbeitung.OffsetX, xBeaberbeitung.OffsetY, xBeaberbeitung.ToolIndex, False, _
                        GetEintauchTyp(xBeaberbeitung.FraesEinfahrTyp), GetEintauchTyp(xBeaberbeitung.FraesAusfahrTyp), xBeaberbeitung.Priority, xStartPoint)
