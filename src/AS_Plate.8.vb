@@ -344,6 +344,8 @@ Partial Public Class AS_Plate
 
                     xFraesLinie = Nothing
 
+                    xTiefe = xBearbeitung.Depth
+
                     If xBearbeitung.IsDrillThrough Then
                         xTiefe = _Staerke
                     End If
@@ -385,7 +387,7 @@ Partial Public Class AS_Plate
                         End Select
 
                         ' The tool radius passed here is half of Diameter.
-                        xFraesLinie = New AS_FraesLinie(xFlaechePolyline, xBearbeitung.Width, New AS_Vector2d(1.0, 0.0), xBearbeitung.Depth, 0.0, xEbeneVon, xKorrekturTyp, xBearbeitung.Diameter / 2, xBearbeitung.Depth2, xBearbeitung.Depth2, xBearbeitung.Diameter2, xBearbeitung.Width, xBearbeitung.Length, xFraesTyp, xBearbeitung.OffsetX, xBearbeitung.OffsetY, xBearbeitung.ToolIndex, False, GetEintauchTyp(xBearbeitung.FraesEinfahrTyp), GetEintauchTyp(xBearbeitung.FraesAusfahrTyp), xBearbeitung.Priority, New AS_Point2d(0.0, 0.0))
+                        xFraesLinie = New AS_FraesLinie(xFlaechePolyline, xBearbeitung.Width, New AS_Vector2d(1.0, 0.0), xTiefe, 0.0, xEbeneVon, xKorrekturTyp, xBearbeitung.Diameter / 2, xBearbeitung.Depth2, xBearbeitung.Depth2, xBearbeitung.Diameter2, xBearbeitung.Width, xBearbeitung.Length, xFraesTyp, xBearbeitung.OffsetX, xBearbeitung.OffsetY, xBearbeitung.ToolIndex, False, GetEintauchTyp(xBearbeitung.FraesEinfahrTyp), GetEintauchTyp(xBearbeitung.FraesAusfahrTyp), xBearbeitung.Priority, New AS_Point2d(0.0, 0.0))
 
                         If pIsPreView Then
                             xArrayListFraesung.Add(xFraesLinie)
