@@ -277,12 +277,14 @@ Public Class AS_PlattenEbene
                                 pRetP2X = pP2X + pLengthX1
                                 pRetP2Y = -pP2Y + -pLengthY2
                                 pZ = pOffsetX - pZ
+                                pZ2 = pOffsetX - pZ2
                             Else
                                 pRetP1X = pLengthX2 - pP1X
                                 pRetP1Y = pP1Y + pLengthY
                                 pRetP2X = pLengthX2 - pP2X
                                 pRetP2Y = pP2Y + pLengthY
                                 pZ = pOffsetX - pZ
+                                pZ2 = pOffsetX - pZ2
                             End If
                         End If
                         pRetP1Z = pZ
