@@ -118,7 +118,7 @@ Public Class AS_PolyTasche
         _Neigung = pNeigung
         _Ebene = pEbene
         _Priority = pPriority
-        _Position = pPosition
+        _Position = New AS_Point2d(pPosition.X, pPosition.Y)
 
     End Sub
     '#################################################################################################################
