@@ -140,6 +140,7 @@ Public Class AS_PolygonClip
 				tThisY = tNextY
 			Loop
 		End If
+		Return True
 	End Function
 
 	Private Function ScanbeamPopY(ByRef pIndex As Integer, ByRef pY As Single, ByRef pMinimum As AS_LocalMinimum)
