@@ -544,6 +544,8 @@ Public Class AS_Polyline
                 'aktuelles Linienstück besorgen
                 If Mathe.KreuzungsPunkt2d(p1X, p1Y, NvX, NvY, ActVertex.X, ActVertex.Y, ActVertex.NvX, ActVertex.NvY, SpX, SpY) Then
                     'gibt es eine Kreuzung
+                Else
+                    Continue For
                 End If
                 l1 = Mathe.TransformBy(p1X, p1Y, NvX, NvY, SpX, SpY)    'Länge der freien Linie
                 l2 = Mathe.TransformBy(ActVertex.X, ActVertex.Y, ActVertex.NvX, ActVertex.NvY, SpX, SpY)  'Länge der Polyline
@@ -669,7 +671,10 @@ Public Class AS_Polyline
             TeilPolyline.Add(New AS_Vertex2d(P0.X, P0.Y))
             For i As Integer = P1Index + 1 To P2Index
                 ActVertex = CType(ArrayList(i), AS_Vertex2d)
-                TeilPolyline.Add(ActVertex)
+                Dim TeilVertex As New AS_Vertex2d(ActVertex.X, ActVertex.Y)
+                TeilVertex.Kenn = ActVertex.Kenn
+                TeilVertex.Offset = ActVertex.Offset
+                TeilPolyline.Add(TeilVertex)
             Next
             TeilPolyline.Add(New AS_Vertex2d(P1.X, P1.Y))
             TeilPolyline.Close()
@@ -1020,7 +1025,7 @@ Public Class AS_Polyline
                     'Ausschnitt zu klein oder genau -------------------------------------
                     'so bald der erste punkt übertroffen wird, muß die Fräserpositon kalkuliert werden 
                     'die auf der Linie liegenden Punkte herausfinden
-                    If vertexPrev.CurrentLaenge + vertexPrev.Laenge > gLen Or mi = Me._Vertexes.Count - 2 Then
+                    If vertexPrev.CurrentLaenge + vertexPrev.Laenge > gLen Or pI = Me._Vertexes.Count - 2 Then
                         tmpL = gLen - vertexPrev.CurrentLaenge
                         gP = New AS_Point2d(vertexPrev.X + tmpL * vertexPrev.NvX, vertexPrev.Y + tmpL * vertexPrev.NvY)
                         RetValue.Add(gP)
@@ -1445,6 +1450,7 @@ Ergebnis:
         For i As Integer = 0 To Me._Vertexes.Count - 1
             TT = New AS_Polyline
             removed = False
+            prevI = -1
             k = tmp.Count - 1
             ' An open polyline keeps its first and last vertex. A closed one also tests its last
             ' vertex against vertex 0.
