@@ -434,7 +434,7 @@ Public Class AS_RechteckTasche
 
         retthis = _Neigung - 90 >= AS_Static.MatheParallelWinkelToleranz
         If retthis Then
-            taschentiefe = _Tiefe / Mathe.Cos(_Neigung - 90)
+            taschentiefe = taschentiefe / Mathe.Cos(_Neigung - 90)
         End If
 
         TascheBreiteHalbe = Breite / 2
