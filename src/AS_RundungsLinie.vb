@@ -280,7 +280,7 @@ Public Class AS_RundungsLinie
     End Set
   End Property
   Public Function Vertex(ByVal index As Integer) As Object
-    If (index > -1) AndAlso (index < _Vertexes.Count) Then
+    If _Vertexes.ContainsKey(index) Then
       Return _Vertexes.Item(index)
     End If
     Return Nothing
@@ -413,8 +413,8 @@ Public Class AS_RundungsLinie
               Dim lParallelLength As Double
               lParallelLength = -Mathe.TransformBy(-lVertex1.NvY, lVertex1.NvX, lVertex1.NvX, lVertex1.NvY,
                                                    lVertex1.ParallelX, lVertex1.ParallelY)
-              lVertex2.ParallelX = -lVertex1.NvY + (Start.RundParalellDif * lVertex1.NvX)
-              lVertex2.ParallelY = lVertex1.NvX + (Start.RundParalellDif * lVertex1.NvY)
+              lVertex2.ParallelX = -lVertex1.NvY + (lParallelLength * lVertex1.NvX)
+              lVertex2.ParallelY = lVertex1.NvX + (lParallelLength * lVertex1.NvY)
             End If
           End If
         End If
@@ -598,10 +598,10 @@ Public Class AS_RundungsLinie
         _LenghtMax = lVertexSpitze.CurrentLaenge
 
         u1 = New AS_Point2d(-lVertexMitte.NvY, lVertexMitte.NvX)
-        u2 = New AS_Point2d(-lVertex.NvY, lVertex.NvX)
+        u2 = New AS_Point2d(-lVertexNew.NvY, lVertexNew.NvX)
         p = New AS_Point2d(0, 0)
         If (Not Mathe.KreuzungsPunkt2d(u1, New AS_Vector2d(lVertexMitte.NvX, lVertexMitte.NvY), _
-                                       u2, New AS_Vector2d(lVertex.NvX, lVertex.NvY), p)) Then
+                                       u2, New AS_Vector2d(lVertexNew.NvX, lVertexNew.NvY), p)) Then
           p = u1
         End If
         lVertexNew.ParallelX = p.X
@@ -621,8 +621,8 @@ Public Class AS_RundungsLinie
           Ende.RundParalellDif = -Mathe.TransformBy(-lVertexNew.NvY, lVertexNew.NvX, lVertexNew.NvX, lVertexNew.NvY,
                                                     lVertexNew.ParallelX, lVertexNew.ParallelY)
           Ende.RundLength = lVertexNew.Laenge
-          lVertexSpitze.ParallelX = -lVertexNew.NvY + (Start.RundParalellDif * lVertexNew.NvX)
-          lVertexSpitze.ParallelY = lVertexNew.NvX + (Start.RundParalellDif * lVertexNew.NvY)
+          lVertexSpitze.ParallelX = -lVertexNew.NvY + (Ende.RundParalellDif * lVertexNew.NvX)
+          lVertexSpitze.ParallelY = lVertexNew.NvX + (Ende.RundParalellDif * lVertexNew.NvY)
         Else
           Ende.RundLength = 0
           Ende.RundParalellDif = 0
@@ -789,8 +789,8 @@ Public Class AS_RundungsLinie
           If Start.IsRund Then
             ' Adds at most lLen+1 arc steps and stops as soon as _LenghtMin drops below pLength.
             lLen = _StartIndex - _StartIndexMin - 2
-            For lIndexStep = 0 To lLen
-              If _LenghtMin - AS_Static.IdentischToleranz < pLength Then
+            For lIndexStep = 0 To lLen + 1
+              If (_LenghtMin - AS_Static.IdentischToleranz < pLength) OrElse (lIndexStep > lLen) Then
                 ' Distance beyond the start. Example: _LenghtMin 0 and pLength -3 give a point 3
                 ' units out along Start.Nv.
                 lLaenge1 = -pLength + _LenghtMin
@@ -827,13 +827,13 @@ Public Class AS_RundungsLinie
           If Me.Ende.IsRund Then
 
             lLen = _EndIndexMax - _EndIndex - 2
-            For lIndexStep = 0 To lLen
-              If _LenghtMax + AS_Static.IdentischToleranz > pLength Then
+            For lIndexStep = 0 To lLen + 1
+              If (_LenghtMax + AS_Static.IdentischToleranz > pLength) OrElse (lIndexStep > lLen) Then
                 lLaenge1 = pLength - _LenghtMax
                 pX = Ende.X + (lLaenge1 * Ende.NvX)
                 pY = Ende.Y + (lLaenge1 * Ende.NvY)
-                If Start.RundLength > AS_Static.IdentischToleranz Then
-                  lLaenge3 = Start.RundParalellDif * ((-lLaenge1) - (Start.RundLength / 2)) / (Start.RundLength / 2)
+                If Ende.RundLength > AS_Static.IdentischToleranz Then
+                  lLaenge3 = Ende.RundParalellDif * ((-lLaenge1) - (Ende.RundLength / 2)) / (Ende.RundLength / 2)
                 Else
                   lLaenge3 = 0
 
@@ -1090,6 +1090,7 @@ Public Class AS_RundungsLinie
       lResultLineEndLenght = _ResultLineEndLength
     Else
       lResultLineEndLenght = _LenghtMax
+      Me.GetVertex(_EndIndex, lKreuzPunktEndX, lKreuzPunktEndY)
     End If
 
     If pIsStart Then
@@ -1196,6 +1197,8 @@ Public Class AS_RundungsLinie
                            lLineNextX, lLineNextY, lLineLength, lLineParallelLength, lLineCurrLength)
 
       Next
+      lResultLineStartX = lStartPunktX
+      lResultLineStartY = lStartPunktY
 
     End If
 
@@ -1259,17 +1262,17 @@ Public Class AS_RundungsLinie
               _ResultLineEndLength = lKreuzPunktLength2
               Exit For
             End If
-            lStartPunktX = lResultLineStartX + (AS_Static.GrundLichtWangeLaengeMin * lLineNvX)
-            lStartPunktY = lResultLineStartY + (AS_Static.GrundLichtWangeLaengeMin * lLineNvY)
-            If Mathe.VektorLaengs2d(lVersatzX, lVersatzY, lStartPunktX, lStartPunktY, lNewNvX, lNewNvY) Then
+            lKreuzPunktEndX = lResultLineStartX + (AS_Static.GrundLichtWangeLaengeMin * lLineNvX)
+            lKreuzPunktEndY = lResultLineStartY + (AS_Static.GrundLichtWangeLaengeMin * lLineNvY)
+            If Mathe.VektorLaengs2d(lVersatzX, lVersatzY, lKreuzPunktEndX, lKreuzPunktEndY, lNewNvX, lNewNvY) Then
               lVersatzNvX = lNewNvX
               lVersatzNvY = lNewNvY
               pEndChanged = True
               pNewEndNvX = lNewNvX
               pNewEndNvY = lNewNvY
             Else
-              lStartPunktX = lKreuzPunktX
-              lStartPunktY = lKreuzPunktY
+              lKreuzPunktEndX = lKreuzPunktX
+              lKreuzPunktEndY = lKreuzPunktY
               lGefunden = True
               lResultLineEndIndex = lInc
               Exit For
@@ -1483,11 +1486,11 @@ Public Class AS_RundungsLinie
 
         ' Parallel segments: this line steps back one segment. At its first segment the next line
         ' steps forward instead. The loop stops when the same index comes up twice.
-        If lLastResultIndex1 = lInc AndAlso lLastResultIndex1 = lInc Then
+        If lLastResultIndex1 = lInc AndAlso lLastResultIndex2 = lResultLineStartIndex Then
           Exit For
         Else
           lLastResultIndex1 = lInc
-          lLastResultIndex2 = lInc
+          lLastResultIndex2 = lResultLineStartIndex
           If lInc > _StartIndex + 1 Then
             lInc = lInc - 1
           Else
@@ -1660,7 +1663,7 @@ Public Class AS_RundungsLinie
       _AngleNullpointLenght = _OriginalLenght + pEndLength
     End If
     If GetKoordinaten(_AngleNullpointLenght, lX, lY, lNvX, lNvY) Then
-      _AngleDrehpoint = New AS_Point2d(lX + (-Offset * (-lNvY)), lY + (-Offset * (lNvX)))
+      _AngleDrehpoint = New AS_Point2d(lX, lY)
     End If
   End Sub
 
