@@ -211,7 +211,7 @@ Public Class AS_Workspace
     Public Function SetAS_Data(ByVal pDescription As String, ByRef pData() As AS_Panel.AS_ExportData, ByVal pCapacity As Integer) As Boolean
         ' The description is replaced even when the record set is rejected.
         Description = pDescription
-        If pCapacity < 3 Then Return False 'Datensatz ist zu klein
+        If pCapacity < 6 Then Return False 'Datensatz ist zu klein
 
         Koordinaten.Origin.X = pData(0).w1_sp
         Koordinaten.Origin.Y = pData(0).h1_sp
@@ -331,6 +331,7 @@ Public Class AS_Workspace
 
         pData(2).kenn_sp = 3
         pData(2).sicht_sp = IsVisBaugruppeNr
+        pData(2).nr11_sp = TextureIndex
 
         pData(3).w1_sp = _Length
         pData(3).h1_sp = _Width
