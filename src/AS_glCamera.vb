@@ -291,6 +291,7 @@ Public Class AS_glCamera
                         ' and the new depth is 0 + 0.1 * 10 = 1.
                         Dim lam1 As Double = (z1 - pNearPlane) / (z1 - z2)
                         pPoint1 = New AS_Point3d(pPoint1.X + (pPoint2.X - pPoint1.X) * lam1, pPoint1.Y + (pPoint2.Y - pPoint1.Y) * lam1, pPoint1.Z + (pPoint2.Z - pPoint1.Z) * lam1)
+                        z1 = pNearPlane
                     Else
                         pIsTrimmed2 = True
                         ' Here lam comes out negative, and point 2 moves back toward point 1.
@@ -298,6 +299,7 @@ Public Class AS_glCamera
                         ' 0 + (0 - 10) * -0.1 = 1.
                         Dim lam1 As Double = (z2 - pNearPlane) / (z1 - z2)
                         pPoint2 = New AS_Point3d(pPoint2.X + (pPoint2.X - pPoint1.X) * lam1, pPoint2.Y + (pPoint2.Y - pPoint1.Y) * lam1, pPoint2.Z + (pPoint2.Z - pPoint1.Z) * lam1)
+                        z2 = pNearPlane
                     End If
 
                 End If
@@ -397,12 +399,14 @@ Public Class AS_glCamera
                         pPoint1X = pPoint1X + (pPoint2X - pPoint1X) * lam1
                         pPoint1Y = pPoint1Y + (pPoint2Y - pPoint1Y) * lam1
                         pPoint1Z = pPoint1Z + (pPoint2Z - pPoint1Z) * lam1
+                        z1 = pNearPlane
                     Else
                         pIsTrimmed2 = True
                         Dim lam1 As Double = (z2 - pNearPlane) / (z1 - z2)
                         pPoint2X = pPoint2X + (pPoint2X - pPoint1X) * lam1
                         pPoint2Y = pPoint2Y + (pPoint2Y - pPoint1Y) * lam1
                         pPoint2Z = pPoint2Z + (pPoint2Z - pPoint1Z) * lam1
+                        z2 = pNearPlane
                     End If
                 End If
             End If
@@ -1495,7 +1499,7 @@ Public Class AS_glCamera
             Dim faktorX As Double = 1 - pScreenMargin / (pScreenHeight * pAspectRatio / 2)
 
             ausdehnung = pNearPlane * Mathe.Tan(pFieldOfView / 2) * faktorY
-            ausdehnungX = ausdehnung * pAspectRatio * faktorX
+            ausdehnungX = pNearPlane * Mathe.Tan(pFieldOfView / 2) * pAspectRatio * faktorX
         End If
 
         Dim nearPlanePoint As New AS_Point3d(EyePoint.X + pNearPlane * -_TargetKoord.VektorZ.X _
