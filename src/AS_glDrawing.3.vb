@@ -62,6 +62,7 @@ Partial Public Class AS_glDrawing
 
                     ' This fills TArray with 100 texture names. The Texturen keys index straight
                     ' into TArray and TextureLoaded, so a key must lie within both arrays.
+                    Gl.glDeleteTextures(100, TArray)
                     Gl.glGenTextures(100, TArray)
 
                     For TexturIndex = 0 To pModelview.Texturen.Count - 1
