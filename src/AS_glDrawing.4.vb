@@ -595,7 +595,7 @@ Partial Public Class AS_glDrawing
         ' 10,000,001 floats, about 40 MB per call. If the output does not fit, glRenderMode
         ' returns a negative count, the loop does not run and _ModelHitAreas stays empty.
         Dim outBuffer(currentStride) As Single
-        Gl.glFeedbackBuffer(currentStride, Gl.GL_3D_COLOR, outBuffer)
+        Gl.glFeedbackBuffer(currentStride, Gl.GL_3D, outBuffer)
 
         Dim renderMode As Integer = Gl.glRenderMode(Gl.GL_FEEDBACK)
 
