@@ -468,6 +468,7 @@ NaechstesObjekt:
                 If luTri = True Then
                     _FeedbackLinesDimCount = index + 100000
                     ReDim _FeedbackLines(_FeedbackLinesDimCount)
+                    luTri = False
                 Else : Exit Do
                 End If
 
@@ -832,6 +833,7 @@ weiter2:
                 If luTri = True Then
                     _FeedbackLinesDimCount = cf + 100000
                     ReDim _FeedbackLines(_FeedbackLinesDimCount)
+                    luTri = False
                 Else : Exit Do
                 End If
 
