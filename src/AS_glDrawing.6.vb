@@ -489,8 +489,8 @@ Partial Public Class AS_glDrawing
                             ' The crossing must lie strictly inside both segments, short of each
                             ' end by IdentischToleranz. Crossings at a shared end are left to the
                             ' end-point test.
-                            If (tT2 > -AS_Static.IdentischToleranz) AndAlso (tT2 < (_FeedbackLines(pL0_Index).Length - AS_Static.IdentischToleranz)) Then
-                                If (kreisschnittwinkel > -AS_Static.IdentischToleranz) AndAlso (kreisschnittwinkel < (_FeedbackLines(pL1_Index).Length - AS_Static.IdentischToleranz)) Then
+                            If (tT2 > AS_Static.IdentischToleranz) AndAlso (tT2 < (_FeedbackLines(pL0_Index).Length - AS_Static.IdentischToleranz)) Then
+                                If (kreisschnittwinkel > AS_Static.IdentischToleranz) AndAlso (kreisschnittwinkel < (_FeedbackLines(pL1_Index).Length - AS_Static.IdentischToleranz)) Then
                                     pIsKreuzPoint = -1
                                 End If
                             End If
