@@ -89,6 +89,7 @@ Partial Public Class AS_glDrawing
                                                                     _FieldOfView, _AspectRatio, _NearPlane, _ScreenHeight,
                                                                     pFaceMousePoint, _DrawEngine.IsOrtho) = True Then
                                     _glCamera.SetTargetDepth(pFaceMousePoint, _NearPlane)
+                                    ModelSpaceFeedbackRotationDepth = True
                                 End If
                                 Exit For
                             ' The next face model entry means this face has no plain point, so the
@@ -170,9 +171,9 @@ Partial Public Class AS_glDrawing
         pY5 = 0
         pZ5 = 0
 
-        pX7 = (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.X
-        pY7 = (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.Y
-        pZ7 = (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.Z
+        pX7 = pCurrKoord.Origin.X + (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.X
+        pY7 = pCurrKoord.Origin.Y + (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.Y
+        pZ7 = pCurrKoord.Origin.Z + (pPfeilschaftbasis + pPfeilkopfbasis) * pCurrKoord.VektorZ.Z
 
 
         pX2 = pCurrKoord.Origin.X + mCirclePunktX1 * pCurrKoord.VektorX.X + mCirclePunktY1 * pCurrKoord.VektorY.X
@@ -365,13 +366,14 @@ Partial Public Class AS_glDrawing
         ' Erstellt den Font
         Dim logfont As GL.LogFont
         Dim hNewFont As Integer
+        Dim hOldFont As IntPtr = IntPtr.Zero
         Dim Count As Integer
 
         logfont = New GL.LogFont
 
         ' A negative height asks GDI for the character height, not the cell height, in logical
         ' units.
-        logfont.nHeight = -12
+        logfont.nHeight = -height
         logfont.nWidth = 0
         logfont.nEscapement = 0
         logfont.nOrientation = 0
@@ -387,7 +389,7 @@ Partial Public Class AS_glDrawing
         logfont.lpszFace = New Char(32) {}
 
         Dim ptr As IntPtr
-        Dim ftyp As String = "Arial"
+        Dim ftyp As String = Typeface
 
 
         Count = Len(ftyp)
@@ -408,7 +410,7 @@ Partial Public Class AS_glDrawing
 
             GL.glColor3f(0.5F, 0.3F, 0.1F)
 
-            GL.SelectObject(CType(hDC, IntPtr), CType(hNewFont, IntPtr))
+            hOldFont = CType(GL.SelectObject(CType(hDC, IntPtr), CType(hNewFont, IntPtr)), IntPtr)
             ID = 1
             If ID = 0 Then
                 MsgBox("Impossible de créer la police de caractère")
@@ -424,13 +426,14 @@ Partial Public Class AS_glDrawing
 
             If Count = 0 Then
                 MsgBox("Impossible de créer la police de caractère")
-                GL.glDeleteLists(CUInt(ID), 96)
+                GL.glDeleteLists(CUInt(1000), 255)
             End If
         Catch ex As Exception
         Finally
             Marshal.FreeHGlobal(ptr)
             ' wglUseFontBitmaps has already copied the glyphs into display lists, so the GDI font
             ' can be deleted right after; the lists stay usable.
+            If hOldFont <> IntPtr.Zero Then GL.SelectObject(CType(hDC, IntPtr), hOldFont)
             GL.DeleteObject(CType(hNewFont, IntPtr))
         End Try
 
