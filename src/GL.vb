@@ -559,7 +559,7 @@ Public Class GL
     ''' </summary>
     Public Declare Sub gluTessProperty Lib "Glu32.dll" (ByVal tess As IntPtr, ByVal which As Integer, ByVal value As Double)
     Public Declare Sub gluTessNormal Lib "Glu32.dll" (ByVal tess As IntPtr, ByVal x As Double, ByVal y As Double, ByVal z As Double)
-    Public Declare Sub gluGetTessProperty Lib "Glu32.dll" (ByVal tess As IntPtr, ByVal which As Integer, ByVal value As Double)
+    Public Declare Sub gluGetTessProperty Lib "Glu32.dll" (ByVal tess As IntPtr, ByVal which As Integer, ByRef value As Double)
     Public Declare Function gluNewNurbsRenderer Lib "Glu32.dll" () As IntPtr
     Public Declare Sub gluDeleteNurbsRenderer Lib "Glu32.dll" (ByVal nobj As IntPtr)
     Public Declare Sub gluBeginSurface Lib "Glu32.dll" (ByVal nobj As IntPtr)
@@ -568,12 +568,12 @@ Public Class GL
     Public Declare Sub gluEndSurface Lib "Glu32.dll" (ByVal nobj As IntPtr)
     Public Declare Sub gluBeginTrim Lib "Glu32.dll" (ByVal nobj As IntPtr)
     Public Declare Sub gluEndTrim Lib "Glu32.dll" (ByVal nobj As IntPtr)
-    Public Declare Sub gluPwlCurve Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal count As Integer, ByVal array As Single, ByVal stride As Integer, ByVal type As UInteger)
+    Public Declare Sub gluPwlCurve Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal count As Integer, ByRef array As Single, ByVal stride As Integer, ByVal type As UInteger)
     Public Declare Sub gluNurbsCurve Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal nknots As Integer, ByVal knot As Single(), ByVal stride As Integer, ByVal ctlarray As Single(), ByVal order As Integer, ByVal type As UInteger)
     Public Declare Sub gluNurbsSurface Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal sknot_count As Integer, ByVal sknot As Single(), ByVal tknot_count As Integer, ByVal tknot As Single(), ByVal s_stride As Integer, ByVal t_stride As Integer, ByVal ctlarray As Single(), ByVal sorder As Integer, ByVal torder As Integer, ByVal type As UInteger)
     Public Declare Sub gluLoadSamplingMatrices Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal modelMatrix As Single(), ByVal projMatrix As Single(), ByVal viewport As Integer())
     Public Declare Sub gluNurbsProperty Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal [property] As Integer, ByVal value As Single)
-    Public Declare Sub gluGetNurbsProperty Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal [property] As Integer, ByVal value As Single)
+    Public Declare Sub gluGetNurbsProperty Lib "Glu32.dll" (ByVal nobj As IntPtr, ByVal [property] As Integer, ByRef value As Single)
 
     ''' <summary>
     ''' A delegate passed here must stay referenced from managed code for as long as the tessellator
@@ -722,7 +722,7 @@ Public Class GL
         GL_INDEX_ARRAY_POINTER_EXT = &H8091
         GL_TEXTURE_COORD_ARRAY_POINTER_EXT = &H8092
         GL_EDGE_FLAG_ARRAY_POINTER_EXT = &H8093
-        GL_DOUBLE_EXT = &H1
+        GL_DOUBLE_EXT = &H140A
     End Enum
 
     'Contants used in methods See documentation for help
@@ -1271,7 +1271,7 @@ Public Class GL
         GL_EMISSION = &H1600
         GL_SHININESS = &H1601
         GL_AMBIENT_AND_DIFFUSE = &H1602
-        GL_COLOR_INDEXES = &H1600
+        GL_COLOR_INDEXES = &H1603
     End Enum
 
     <Flags()> Enum TextureEnvParameter As UInteger 'Contants used in methods See documentation for help
@@ -1677,7 +1677,7 @@ Public Class GL
         glcTextureGenR = &HC62
         glcTextureGenS = &HC60
         glcTextureGenT = &HC61
-        glcVertexarray = &HDB8
+        glcVertexarray = &H8074
     End Enum
 
     <Flags()> Enum Texture As UInteger 'Contants used in methods See documentation for help
@@ -1972,12 +1972,13 @@ Private Class BITMAPINFOHEADER
         Using bmp As New Bitmap(1, 1)
             Using g As Graphics = System.Drawing.Graphics.FromImage(bmp)
                 Dim dc As IntPtr = g.GetHdc()
-                Dim oldfont As IntPtr = SelectObject(dc, font.ToHfont)
+                Dim hfont As IntPtr = font.ToHfont
+                Dim oldfont As IntPtr = SelectObject(dc, hfont)
                 ' The first call passes a zero-length buffer and a null pointer, so GDI fills gm
                 ' and returns only the byte size the outline needs. That size drives both the
                 ' allocation and the walk below. The format code 2 belongs with the polygon-header
                 ' and curve-header parsing below, so change neither without the other.
-                Dim iSize As Integer = GetGlyphOutline(dc, AscW(c), 2, gm, 0, IntPtr.Zero, mat)
+                Dim iSize As Integer = CInt(GetGlyphOutlineW(dc, CUInt(AscW(c)), 2, gm, 0, IntPtr.Zero, mat))
                 ' Unmanaged memory is not collected; the Finally frees it on every path, including
                 ' the throw.
                 Dim pBuffer As IntPtr = Marshal.AllocHGlobal(iSize)
@@ -1985,7 +1986,7 @@ Private Class BITMAPINFOHEADER
                     ' This call uses the same character, format and matrix as the sizing call, so
                     ' the buffer and gm describe the same glyph under the same transform. A return
                     ' of zero raises an exception that carries the code.
-                    Dim err As UInteger = CUInt(GetGlyphOutline(dc, AscW(c), 2, gm, CUInt(iSize), pBuffer, mat))
+                    Dim err As UInteger = GetGlyphOutlineW(dc, CUInt(AscW(c)), 2, gm, CUInt(iSize), pBuffer, mat)
                     If CULng(err) > 0 Then
                         Dim hbrsize As Integer = Marshal.SizeOf(GetType(TTPOLYGONHEADER))
                         Dim hcsize As Integer = Marshal.SizeOf(GetType(TTPOLYCURVEHEADER))
@@ -2000,7 +2001,7 @@ Private Class BITMAPINFOHEADER
                         ' by curve records. The walk ends when offset reaches iSize, so iSize must
                         ' be the exact byte total reported by the sizing call.
                         While offset < iSize
-                            Dim lpOffset As New IntPtr(pBuffer.ToInt32 + offset)
+                            Dim lpOffset As New IntPtr(pBuffer.ToInt64 + offset)
                             Dim hrgn As TTPOLYGONHEADER = DirectCast(Marshal.PtrToStructure(lpOffset, GetType(TTPOLYGONHEADER)), TTPOLYGONHEADER)
                             ' pfxStart is the first point of the contour, and the first curve
                             ' record continues from it.
@@ -2013,7 +2014,7 @@ Private Class BITMAPINFOHEADER
                             Dim endPolygon As Integer = offset + hrgn.cb
                             offset += hbrsize
                             While offset < endPolygon
-                                Dim lpCurveOffset As New IntPtr(pBuffer.ToInt32 + offset)
+                                Dim lpCurveOffset As New IntPtr(pBuffer.ToInt64 + offset)
                                 Dim hcurve As TTPOLYCURVEHEADER = DirectCast(Marshal.PtrToStructure(lpCurveOffset, GetType(TTPOLYCURVEHEADER)), TTPOLYCURVEHEADER)
                                 offset += hcsize
                                 ' cpfx POINTFX entries follow each curve header directly. After
@@ -2021,7 +2022,7 @@ Private Class BITMAPINFOHEADER
                                 ' polygon header.
                                 Dim bpfx(hcurve.cpfx - 1) As POINTFX
                                 For i As Integer = 0 To CInt(hcurve.cpfx) - 1
-                                    Dim lpCurvePointOffset As New IntPtr(pBuffer.ToInt32 + offset)
+                                    Dim lpCurvePointOffset As New IntPtr(pBuffer.ToInt64 + offset)
                                     bpfx(i) = DirectCast(Marshal.PtrToStructure(lpCurvePointOffset, GetType(POINTFX)), POINTFX)
                                     offset += pointsize
                                 Next
@@ -2054,6 +2055,8 @@ Private Class BITMAPINFOHEADER
                     End If
                     ' The HDC must be released before the Using block disposes g, and g cannot
                     ' draw while the HDC is held.
+                    SelectObject(dc, oldfont)
+                    DeleteObject(hfont)
                     g.ReleaseHdc(dc)
                 Finally
                     Marshal.FreeHGlobal(pBuffer)
@@ -2179,12 +2182,14 @@ Private Class BITMAPINFOHEADER
         Dim ii As Integer
 
         Dim nVt As Double()()
+        Dim nPin As GCHandle() = Nothing
         Try
             ii = 0 ' == Dimmen
             ' The upper bound pVertexCount + 1 gives pVertexCount + 2 slots. ii grows only for
             ' Kenn 0 and 1, so it never passes pVertexCount. nVt also keeps a reference to every
             ' coordinate array handed to GLU until after gluTessEndPolygon.
             ReDim nVt(pVertexCount + 1)
+            ReDim nPin(pVertexCount + 1)
             'Tess
             Tao.OpenGl.Glu.gluTessBeginPolygon(tessObj, System.IntPtr.Zero)
             For i = 0 To pVertexCount - 1
@@ -2195,6 +2200,7 @@ Private Class BITMAPINFOHEADER
 
                     'Daten
                     nVt(ii) = New Double() {pVertex(i).X, pVertex(i).Y, 0}
+                    nPin(ii) = GCHandle.Alloc(nVt(ii), GCHandleType.Pinned)
                     ' The same array is passed as coordinates and as vertex data. VertexCallbk
                     ' reads three doubles back from the data pointer, so each array must hold x, y
                     ' and z.
@@ -2205,6 +2211,7 @@ Private Class BITMAPINFOHEADER
 
                     'Daten
                     nVt(ii) = New Double() {pVertex(i).X, pVertex(i).Y, 0}
+                    nPin(ii) = GCHandle.Alloc(nVt(ii), GCHandleType.Pinned)
                     Tao.OpenGl.Glu.gluTessVertex(tessObj, nVt(ii), nVt(ii))
                     ii = ii + 1
 
@@ -2215,8 +2222,13 @@ Private Class BITMAPINFOHEADER
             ' GLU runs the Begin and Vertex callbacks synchronously inside this call, filling
             ' CodeVertexX and CodeVertexY.
             Tao.OpenGl.Glu.gluTessEndPolygon(tessObj)
-            Tao.OpenGl.Glu.gluDeleteTess(tessObj)
         Finally
+            Tao.OpenGl.Glu.gluDeleteTess(tessObj)
+            If nPin IsNot Nothing Then
+                For Each h As GCHandle In nPin
+                    If h.IsAllocated Then h.Free()
+                Next
+            End If
             ' Always leaves GL_SMOOTH in the current context, whatever shading model was active
             ' before Tess.
             glShadeModel(ShadingModel.GL_SMOOTH)
