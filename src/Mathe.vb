@@ -36,7 +36,7 @@ Public Class Mathe
             ' here, because the horizontal share is then at least 0.99 of the length.
             If W < w1 Then Return -Atn((-H + h1) / (W - w1))
             ' Example: (0,0) to (-10,0) gives 180 - 0, exactly 180.
-            If h1 < H + 0.00001 Then Return 180 - Atn((-H + h1) / (W - w1))
+            If h1 > H - 0.00001 Then Return 180 - Atn((-H + h1) / (W - w1))
             Return -180 - Atn((-H + h1) / (W - w1))
         End If
     End Function
@@ -628,8 +628,8 @@ Public Class Mathe
             Mathe.Swap(p2X, p3X)
             Mathe.Swap(p2Y, p3Y)
         Else
-            Mathe.Swap(p1X, p2X)
-            Mathe.Swap(p1Y, p2Y)
+            Mathe.Swap(p1X, p3X)
+            Mathe.Swap(p1Y, p3Y)
         End If
 
         If Mathe.VektorLaengs2d(p1X, p1Y, p2X, p2Y, VectorX, VectorY) Then
