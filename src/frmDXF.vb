@@ -79,7 +79,7 @@ Public Class frmDXF
 
         ' Rounding here only affects the display. Example: 2.46 is shown as "2.5", while the
         ' stored factor stays 2.46.
-        Me.txtFaktor.Text = Format(Math.Round(AS_FunktionsManger.DxfOeffnenProperties.Faktor * 10) / 10, "0.#")
+        If Not Me.txtFaktor.Focused Then Me.txtFaktor.Text = Format(Math.Round(AS_FunktionsManger.DxfOeffnenProperties.Faktor * 10) / 10, "0.#")
         Me.lblX.Text = "X = " & Mathe.FormatToInputString((_BoundingBox.MaxX - _BoundingBox.MinX) / AS_FunktionsManger.DxfOeffnenProperties.Faktor)
         Me.lblY.Text = "Y = " & Mathe.FormatToInputString((_BoundingBox.MaxY - _BoundingBox.MinY) / AS_FunktionsManger.DxfOeffnenProperties.Faktor)
         Me.lblZ.Text = "Z = " & Mathe.FormatToInputString((_BoundingBox.MaxZ - _BoundingBox.MinZ) / AS_FunktionsManger.DxfOeffnenProperties.Faktor)
@@ -130,19 +130,19 @@ Public Class frmDXF
     Private Sub txtOriginX_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOriginX.TextChanged
         If _ControlsLocked Then Exit Sub
 
-        AS_FunktionsManger.DxfOeffnenProperties.OriginX = Mathe.ToMeterFromInput(txtOriginX.Text)
+        AS_FunktionsManger.DxfOeffnenProperties.OriginX = Mathe.ToMeterFromInput(txtOriginX.Text) * AS_FunktionsManger.DxfOeffnenProperties.Faktor
     End Sub
 
     Private Sub txtOriginY_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOriginY.TextChanged
         If _ControlsLocked Then Exit Sub
 
-        AS_FunktionsManger.DxfOeffnenProperties.OriginY = Mathe.ToMeterFromInput(txtOriginY.Text)
+        AS_FunktionsManger.DxfOeffnenProperties.OriginY = Mathe.ToMeterFromInput(txtOriginY.Text) * AS_FunktionsManger.DxfOeffnenProperties.Faktor
     End Sub
 
     Private Sub txtOriginZ_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOriginZ.TextChanged
         If _ControlsLocked Then Exit Sub
 
-        AS_FunktionsManger.DxfOeffnenProperties.OriginZ = Mathe.ToMeterFromInput(txtOriginZ.Text)
+        AS_FunktionsManger.DxfOeffnenProperties.OriginZ = Mathe.ToMeterFromInput(txtOriginZ.Text) * AS_FunktionsManger.DxfOeffnenProperties.Faktor
     End Sub
 
     Private Sub cmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStart.Click
