@@ -100,8 +100,10 @@ Public Class frmMain
                 ' height+1 pixels. An 80 by 24 button gets a 79 by 23 rectangle, so the border
                 ' stays inside the item.
                 Dim bounds__1 As New Rectangle(Point.Empty, e.Item.Size - New Size(1, 1))
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 194, 224, 255)), bounds__1)
-                e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 51, 153, 255)), bounds__1)
+                Using br As New SolidBrush(Color.FromArgb(255, 194, 224, 255)), pn As New Pen(Color.FromArgb(255, 51, 153, 255))
+                    e.Graphics.FillRectangle(br, bounds__1)
+                    e.Graphics.DrawRectangle(pn, bounds__1)
+                End Using
             Else
                 MyBase.OnRenderButtonBackground(e)
             End If
