@@ -77,11 +77,15 @@ Public Class uscAchse
     End Sub
 
     Private Sub cmdAchse90_Click(sender As System.Object, e As System.EventArgs) Handles cmdAchse90.Click
-        _DrawInterface.KeyInput(Tools.MKeyboard.OTHER22, "90", Tools.MKeyboard.ENTER_ESC)
+        If _DrawInterface Is Nothing = False Then
+            _DrawInterface.KeyInput(Tools.MKeyboard.OTHER22, "90", Tools.MKeyboard.ENTER_ESC)
+        End If
     End Sub
 
     Private Sub cmdAchse_0_0_Click(sender As System.Object, e As System.EventArgs) Handles cmdAchse_0_0.Click
-        _DrawInterface.KeyInput(Tools.MKeyboard.OTHER8, "0", Tools.MKeyboard.ENTER_ESC)
+        If _DrawInterface Is Nothing = False Then
+            _DrawInterface.KeyInput(Tools.MKeyboard.OTHER8, "0", Tools.MKeyboard.ENTER_ESC)
+        End If
     End Sub
 
     ''' <summary>
@@ -108,11 +112,11 @@ Public Class uscAchse
 
     Private Sub txtAchseNeigung_Leave(sender As System.Object, e As System.EventArgs) Handles txtAchseNeigung.Leave, txtSchnittUnten.Leave, txtSchnittOben.Leave, txtAchs_Z.Leave, txtAchsNeigung.Leave, txtAchsGrund.Leave
         If TypeOf sender Is TextBox Then
-            ' Only when ColorFocus is not white is MaxLength reset, so with white the select-all
-            ' on click happens only once per box.
+            ' MaxLength is reset on every leave. The colour is reset only when ColorFocus is
+            ' not white.
+            Dim oTxtBox As TextBox = DirectCast(sender, TextBox)
+            oTxtBox.MaxLength = 0
             If AS_Static.ColorFocus = Color.White = False Then
-                Dim oTxtBox As TextBox = DirectCast(sender, TextBox)
-                oTxtBox.MaxLength = 0
                 oTxtBox.BackColor = Color.White
             End If
         End If
@@ -260,7 +264,9 @@ Public Class uscAchse
     ''' Both close buttons end up here.
     ''' </summary>
     Private Sub cmdAchseClose_Click(sender As System.Object, e As System.EventArgs) Handles cmdAchseClose.Click, cmdClose.Click
-        _DrawInterface.SetStatus(Tools.MSystemStatus.SEL_AXIS, True, 0, False, 0, False, 0, False, 0, False, 0, False)
+        If _DrawInterface Is Nothing = False Then
+            _DrawInterface.SetStatus(Tools.MSystemStatus.SEL_AXIS, True, 0, False, 0, False, 0, False, 0, False, 0, False)
+        End If
     End Sub
 
 End Class
