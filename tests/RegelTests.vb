@@ -103,6 +103,9 @@ Public Class RegelTests
                        Assert.Equal(5.0, Messen(AS_MessP_Type.Point, P(2, 0, 5), Nothing, AS_MessP_Type.Line, o, P(10, 0, 0)), 6)
                        Assert.Equal(3.0, Messen(AS_MessP_Type.Point, P(1, 2, 3), Nothing, AS_MessP_Type.Plane, o, z), 6)
                        Assert.Equal(Math.Sqrt(29), Messen(AS_MessP_Type.Line, P(0, 0, 2), P(1, 0, 2), AS_MessP_Type.Line, P(0, 5, 0), P(1, 5, 0)), 6)
+                       ' eine Linie kuerzer als die Toleranz misst als Punkt senkrecht zur anderen Linie
+                       Assert.Equal(5.0, Messen(AS_MessP_Type.Line, P(2, 0, 5), P(2, 0, 5), AS_MessP_Type.Line, o, P(10, 0, 0)), 6)
+                       Assert.Equal(5.0, Messen(AS_MessP_Type.Line, o, P(10, 0, 0), AS_MessP_Type.Line, P(2, 0, 5), P(2, 0, 5)), 6)
                        Assert.Equal(1.0, Messen(AS_MessP_Type.Line, P(0, 0, 1), P(1, 0, 1), AS_MessP_Type.Plane, o, z), 6)
                        Assert.Equal(-2.0, Messen(AS_MessP_Type.Line, o, P(0, 0, 1), AS_MessP_Type.Plane, o, z))
                        Assert.Equal(0.8, Messen(AS_MessP_Type.Plane, P(0, 0, 0.2), z, AS_MessP_Type.Plane, P(5, 5, 1), z), 6)
