@@ -681,7 +681,7 @@ Public Class AS_FunktionsManger
     ''' points, helper segments and error code in MessenProperties.
     ''' </summary>
     Public Shared Sub Messen_GetResult()
-        Dim tolerListancza As Double
+        Dim toleranzLinie As Double
 
         Dim combination As Integer
 
@@ -696,7 +696,7 @@ Public Class AS_FunktionsManger
 
         ' Lines shorter than five times the identity tolerance are handled as points at their
         ' midpoint, for example a tolerance of 0.01 gives 0.05.
-        tolerListancza = AS_Static.IdentischToleranz * 5
+        toleranzLinie = AS_Static.IdentischToleranz * 5
 
         ' combination codes are 0 point to point, 1 point to line, 2 point to plane, 3 line to
         ' line, 4 line to plane, 5 plane to plane; -1 stays for pairs that include None.
@@ -718,7 +718,7 @@ Public Class AS_FunktionsManger
                         lineP2 = New AS_Point3d(MessenProperties.MessPunkt2_LineP2)
                         ' AndAlso means VektorLaengs3d only runs for lines longer than the
                         ' tolerance; otherwise x, y, z keep their earlier values.
-                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > tolerListancza) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
+                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > toleranzLinie) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
                             combination = 1
                             MessenProperties.ResultP2 = lineP1
                         Else
@@ -738,7 +738,7 @@ Public Class AS_FunktionsManger
             Case AS_MessP_Type.Line
                 lineP1 = New AS_Point3d(MessenProperties.MessPunkt1_LineP1)
                 lineP2 = New AS_Point3d(MessenProperties.MessPunkt1_LineP2)
-                If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > tolerListancza) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
+                If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > toleranzLinie) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
                     combination = 1
                 Else
                     combination = 0
@@ -751,7 +751,7 @@ Public Class AS_FunktionsManger
                     Case AS_MessP_Type.Line
                         lineP1 = New AS_Point3d(MessenProperties.MessPunkt2_LineP1)
                         lineP2 = New AS_Point3d(MessenProperties.MessPunkt2_LineP2)
-                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > tolerListancza) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, plane_x, plane_y, plane_z, 0.0#) Then
+                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > toleranzLinie) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, plane_x, plane_y, plane_z, 0.0#) Then
                             If combination = 0 Then
                                 combination = 1
                                 x = plane_x
@@ -797,7 +797,7 @@ Public Class AS_FunktionsManger
                         lineP2 = New AS_Point3d(MessenProperties.MessPunkt2_LineP2)
                         ' The line's direction is written to x, y, z only for the validity test;
                         ' it is overwritten by the plane's direction below.
-                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > tolerListancza) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
+                        If (Mathe.Distance3d(lineP1.X, lineP1.Y, lineP1.Z, lineP2.X, lineP2.Y, lineP2.Z) > toleranzLinie) AndAlso Mathe.VektorLaengs3d(lineP1, lineP2, x, y, z, 0.0#) Then
                             combination = 4
                         Else
                             combination = 2
