@@ -1247,12 +1247,9 @@ Public Class AS_ControlDesigner
 
       Dim curr_Control_Grouping As Panel
       curr_Control_Grouping = CType(sender, Panel)
-      Dim Gra As Graphics
-      Gra = curr_Control_Grouping.CreateGraphics()
       ' Painting uses e.Graphics, so the draw interface paints into the clip the Paint event
       ' supplies.
       _DrawInterface.EventHandler_ControlDesigner(AS_DrawInterface.AS_EventType.PanelPaint, curr_Control_Grouping.Tag, 0, 0, curr_Control_Grouping.Width, curr_Control_Grouping.Height, e.Graphics)
-      Gra.Dispose()
 
     End If
   End Sub

@@ -410,7 +410,7 @@ Partial Public Class AS_glDrawing
 
             GL.glColor3f(0.5F, 0.3F, 0.1F)
 
-            hOldFont = CType(GL.SelectObject(CType(hDC, IntPtr), CType(hNewFont, IntPtr)), IntPtr)
+            hOldFont = GL.SelectObject(CType(hDC, IntPtr), CType(hNewFont, IntPtr))
             ID = 1
             If ID = 0 Then
                 MsgBox("Impossible de créer la police de caractère")
