@@ -925,7 +925,7 @@ Public Class AS_Polyline
         Dim i As Integer = 0                        'Index des gelesenen Sortlistenvarrays
         Dim gLen As Double                          'tmp Wert
         Dim prevLen As Double                       'tmp wert
-        Dim dodter As Boolean = False               'Tmp flag
+        Dim punktErzeugt As Boolean = False               'Tmp flag
         Dim vertexPrev As AS_Vertex2d               'tmp Vertex
         Dim vertex As AS_Vertex2d                   'tmp vertex
         Dim gP As AS_Point2d                        'tmp punkt
@@ -942,7 +942,7 @@ Public Class AS_Polyline
             gLen = pLenghtValues.GetByIndex(i)
             prevLen = gLen - pFraeserBreite / 2
             nextL = gLen + pFraeserBreite / 2
-            dodter = False
+            punktErzeugt = False
             'Suchen der nächsten erreichten LenghtPoints--------------------------------
             For pI As Integer = 0 To Me._Vertexes.Count - 2
                 vertexPrev = CType(Me._Vertexes(pI), AS_Vertex2d)
@@ -971,7 +971,7 @@ Public Class AS_Polyline
                                         RetValue.Add(Spitze)
                                         '.....................................
                                         'weitergehen und das nächste loch kontrollieren
-                                        dodter = True
+                                        punktErzeugt = True
                                         i += 1
                                         If i > pLenghtValues.Count - 1 Then
                                             Exit For              'Werte alle abgearbeitet
@@ -984,14 +984,14 @@ Public Class AS_Polyline
                                     End If
                                 Next
                             End If
-                            If dodter Then Exit For
+                            If punktErzeugt Then Exit For
                         Next
                     Else
                         Exit For
                     End If
                     ' The value loop keeps the same segment after a tip, so several holes on one
                     ' segment are handled before pI advances.
-                    dodter = False
+                    punktErzeugt = False
                 Next
                 If i > pLenghtValues.Count - 1 Then Exit For
             Next
@@ -1011,16 +1011,16 @@ Public Class AS_Polyline
         Dim vertexPrev As AS_Vertex2d               'tmp Vertex
         Dim gP As AS_Point2d                        'tmp punkt
         Dim tmpL As Double                          'tmp wert
-        Dim dodter As Boolean = False               'Tmp flag
+        Dim punktErzeugt As Boolean = False               'Tmp flag
         'ignoriere geschlossene Polylinien
         If Me._Lenght > AS_Static.IdentischToleranz AndAlso Me._IsClosed = False AndAlso pLenghtValues.Values.Count > 0 Then
             'Suchen der nächsten erreichten LenghtPoints--------------------------------
             i = 0
             gLen = pLenghtValues.GetByIndex(i)
-            dodter = False
+            punktErzeugt = False
             For pI As Integer = 0 To Me._Vertexes.Count - 2
                 vertexPrev = CType(Me._Vertexes(pI), AS_Vertex2d)
-                dodter = False
+                punktErzeugt = False
                 For mi As Integer = i To pLenghtValues.Count - 1
                     'Ausschnitt zu klein oder genau -------------------------------------
                     'so bald der erste punkt übertroffen wird, muß die Fräserpositon kalkuliert werden 
@@ -1029,7 +1029,7 @@ Public Class AS_Polyline
                         tmpL = gLen - vertexPrev.CurrentLaenge
                         gP = New AS_Point2d(vertexPrev.X + tmpL * vertexPrev.NvX, vertexPrev.Y + tmpL * vertexPrev.NvY)
                         RetValue.Add(gP)
-                        dodter = True
+                        punktErzeugt = True
                         i += 1
                         If i > pLenghtValues.Count - 1 Then Exit For              'Werte alle abgearbeitet
                         gLen = pLenghtValues.GetByIndex(i)

@@ -147,8 +147,8 @@ Partial Public Class AS_glDrawing
             ' Cleared here so that only requests raised while this run is in progress abort it.
             pModelView.ModelFeedback_MustUpdate = False
 
-            Dim Treppe As Integer
-            Treppe = 0
+            Dim Durchlauf As Integer
+            Durchlauf = 0
             Do While True
 
                 'BoundingBox Anfang herstellen
@@ -472,9 +472,9 @@ NaechstesObjekt:
                 Else : Exit Do
                 End If
 
-                ' Treppe caps the entity walk at two passes.
-                Treppe += 1
-                If Treppe = 2 Then Exit Do
+                ' Durchlauf caps the entity walk at two passes.
+                Durchlauf += 1
+                If Durchlauf = 2 Then Exit Do
             Loop
 
             pModelView.ModelFeedback_MustUpdate = False
@@ -616,8 +616,8 @@ NaechstesObjekt:
             ZaehlerDoEvents = 0
             pModelView.ModelFeedback_MustUpdate = False
 
-            Dim Treppe As Integer
-            Treppe = 0
+            Dim Durchlauf As Integer
+            Durchlauf = 0
             Do While True
 
                 btx = 0
@@ -837,8 +837,8 @@ weiter2:
                 Else : Exit Do
                 End If
 
-                Treppe += 1
-                If Treppe = 2 Then Exit Do
+                Durchlauf += 1
+                If Durchlauf = 2 Then Exit Do
             Loop
 
         End If
