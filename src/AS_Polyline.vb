@@ -671,10 +671,7 @@ Public Class AS_Polyline
             TeilPolyline.Add(New AS_Vertex2d(P0.X, P0.Y))
             For i As Integer = P1Index + 1 To P2Index
                 ActVertex = CType(ArrayList(i), AS_Vertex2d)
-                Dim TeilVertex As New AS_Vertex2d(ActVertex.X, ActVertex.Y)
-                TeilVertex.Kenn = ActVertex.Kenn
-                TeilVertex.Offset = ActVertex.Offset
-                TeilPolyline.Add(TeilVertex)
+                TeilPolyline.Add(ActVertex.Clone())
             Next
             TeilPolyline.Add(New AS_Vertex2d(P1.X, P1.Y))
             TeilPolyline.Close()
