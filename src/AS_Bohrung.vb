@@ -189,7 +189,7 @@ Public Class AS_Bohrung
         End If
 
         Dim pCircle As New AS_Circle(0, 0, _DN / 2)
-        pCircle.GetCirclePoints(_FacesCount, True, _CirclePoints, AS_Static.IdentischToleranz <> 0)
+        pCircle.GetCirclePoints(_FacesCount, True, _CirclePoints, AS_Static.IdentischToleranz)
     End Sub
     ''' <summary>
     ''' Writes the same two-record layout as GetSaveData into export records: first the plane, then

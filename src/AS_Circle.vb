@@ -90,11 +90,11 @@ Public Class AS_Circle
     ''' <param name="pPointDouble">der output</param>
     ''' <param name="pToleranz">toleranzwert</param>
     ''' <returns>wahr, wenn bei radius größer gleich -toleranz ein kreis erstellt werden kann, ansonsten falsch</returns>
-    Public Function GetCirclePoints(ByVal pCount As Double, ByVal pIsImUhrzeigersinn As Boolean, ByRef pPointDouble(,) As Double, ByVal pToleranz As Boolean)
+    Public Function GetCirclePoints(ByVal pCount As Double, ByVal pIsImUhrzeigersinn As Boolean, ByRef pPointDouble(,) As Double, ByVal pToleranz As Double)
         ' Points are relative to the origin, not to the centre. pPointDouble needs at least pCount
         ' rows and two columns. Example: pCount 4 gives angles 0, 90, 180, 270, or 0, -90, -180,
         ' -270 clockwise. pCount 0 writes nothing.
-        If _Radius >= CDbl(pToleranz) Then
+        If _Radius >= -pToleranz Then
             Dim i As Integer
             Dim anzahl As Integer = Math.Max(1, pCount)
             Dim theta As Double = 0
@@ -119,11 +119,11 @@ Public Class AS_Circle
     ''' <param name="pPointDouble">der output</param>
     ''' <param name="pToleranz">toleranzwert</param>
     ''' <returns>wahr, wenn bei radius größer gleich -toleranz ein kreis erstellt werden kann, ansonsten falsch</returns>
-    Public Function GetCirclePoints(ByVal pCount As Double, ByVal pStartAngle As Double, ByVal pAngleToAdd As Double, ByRef pPointDouble(,) As Double, ByVal pToleranz As Boolean)
+    Public Function GetCirclePoints(ByVal pCount As Double, ByVal pStartAngle As Double, ByVal pAngleToAdd As Double, ByRef pPointDouble(,) As Double, ByVal pToleranz As Double)
         ' Each step is pAngleToAdd divided by the count, and the last point is one step short of
         ' the end: start 0, add 90, count 3 gives 0, 30, 60. Points are again relative to the
         ' origin.
-        If _Radius >= CDbl(pToleranz) Then
+        If _Radius >= -pToleranz Then
             Dim i As Integer
             Dim anzahl As Integer = Math.Max(1, pCount)
             Dim theta As Double = pStartAngle

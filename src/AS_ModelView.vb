@@ -834,7 +834,7 @@ Public Class AS_ModelView
         ' draw umkreis circle
         LayerIndex = AS_glDrawing.AS_LayerType.Kreutz_Hellblau
         Dim mCircle As New AS_Circle(0, 0, l3)
-        mCircle.GetCirclePoints(32, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(32, True, points2D, AS_Static.IdentischToleranz)
         For k = 0 To 31
             points3D(k) = New AS_Point3d(0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.X) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.X), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Y) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Y), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Z) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Z))
         Next
@@ -1144,7 +1144,7 @@ Public Class AS_ModelView
                 tmpPunktAnzahl = 7
             End If
 
-            mCircle.GetCirclePoints(tmpPunktAnzahl, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+            mCircle.GetCirclePoints(tmpPunktAnzahl, True, points2D, AS_Static.IdentischToleranz)
             ' The outer ring uses indexes 0 to n − 1, and the inner ring, whose radius is smaller
             ' by mBrQuadHalb, starts at 16. The fixed offset of 16 requires n ≤ 16, which the
             ' counts 16, 5 and 7 meet. The turn here has the same mirrored form as Setpoints.
@@ -1157,7 +1157,7 @@ Public Class AS_ModelView
             ' innerer Kreis
 
             mCircle = New AS_Circle(0, 0, mLenPfeil - mBrQuadHalb)
-            mCircle.GetCirclePoints(tmpPunktAnzahl, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+            mCircle.GetCirclePoints(tmpPunktAnzahl, True, points2D, AS_Static.IdentischToleranz)
             For k = 0 To tmpPunktAnzahl - 1
                 tmpDelX = points2D(k, 0) * tmpK_Radius_1 * cosinus + points2D(k, 1) * tmpK_Radius_2 * sinus
                 tmpDelY = points2D(k, 0) * tmpK_Radius_1 * sinus + points2D(k, 1) * tmpK_Radius_2 * -cosinus
@@ -1414,7 +1414,7 @@ Public Class AS_ModelView
 
         '' selection area Inkreis
         Dim mCircle As New AS_Circle(0, 0, l4)
-        mCircle.GetCirclePoints(16, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(16, True, points2D, AS_Static.IdentischToleranz)
         For k = 0 To 15
             points3D(k) = New AS_Point3d(0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.X) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.X), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Y) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Y), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Z) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Z))
         Next
@@ -1617,7 +1617,7 @@ Public Class AS_ModelView
             ' innerer kreis "z" pfeil:
             ' kleine pfeil circle:
 
-            mCircle.GetCirclePoints(4, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+            mCircle.GetCirclePoints(4, True, points2D, AS_Static.IdentischToleranz)
             For k = 0 To 3
                 points3D(k) = New AS_Point3d(0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.X) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.X) + (l6 * _DrawEngine.CurrKreuzCoord.VektorZ.X), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Y) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Y) + (l6 * _DrawEngine.CurrKreuzCoord.VektorZ.Y), 0 + (points2D(k, 0) * _DrawEngine.CurrKreuzCoord.VektorX.Z) + (points2D(k, 1) * _DrawEngine.CurrKreuzCoord.VektorY.Z) + (l6 * _DrawEngine.CurrKreuzCoord.VektorZ.Z))
             Next
@@ -1644,7 +1644,7 @@ Public Class AS_ModelView
         mCircle = New AS_Circle(0, 0, l3)
         ' points3D is reused for the cone: indexes 0 to 9 are overwritten from here on, so the
         ' shaft quads above must stay before this point.
-        mCircle.GetCirclePoints(8, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(8, True, points2D, AS_Static.IdentischToleranz)
 
         Dim x1 As Double = Mathe.Cos(_DrawEngine.Angle)
         Dim y1 As Double = Mathe.Sin(_DrawEngine.Angle)
@@ -1713,7 +1713,7 @@ Public Class AS_ModelView
         ' circle outsite:
 
         Dim mCircle As New AS_Circle(0, 0, l1)
-        mCircle.GetCirclePoints(32, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(32, True, points2D, AS_Static.IdentischToleranz)
 
 
         For k = 0 To 8
@@ -1729,7 +1729,7 @@ Public Class AS_ModelView
 
 
         mCircle = New AS_Circle(0, 0, l2)
-        mCircle.GetCirclePoints(32, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(32, True, points2D, AS_Static.IdentischToleranz)
 
 
         For k = 0 To 8
@@ -1833,7 +1833,7 @@ Public Class AS_ModelView
         l1 = 500 * factor
         l2 = 10 * factor    ' kleine viertel kreis um mitte punkt 4 punkt
         Dim mCircle As New AS_Circle(0, 0, l2)
-        mCircle.GetCirclePoints(4, True, points2D, Not (AS_Static.IdentischToleranz = 0))
+        mCircle.GetCirclePoints(4, True, points2D, AS_Static.IdentischToleranz)
 
         ' quad:
         points2D(4, 0) = points2D(0, 0)

@@ -87,7 +87,7 @@ Partial Public Class AS_glDrawing
                 ' at pP1.
                 ptempCircle = New AS_Circle(0, 0, tempOffset * 0.7)
                 ReDim tempPointArray(7, 1)
-                ptempCircle.GetCirclePoints(8, True, tempPointArray, AS_Static.IdentischToleranz <> 0)
+                ptempCircle.GetCirclePoints(8, True, tempPointArray, AS_Static.IdentischToleranz)
 
                 For i = 0 To 7
                     tempPoint3dArray(i) = New AS_Point3d(pP1.X + tempPointArray(i, 0) * _glCamera.TargetKoord.VektorX.X + tempPointArray(i, 1) * _glCamera.TargetKoord.VektorY.X, _

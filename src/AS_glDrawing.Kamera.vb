@@ -144,14 +144,14 @@ Partial Public Class AS_glDrawing
         ReDim mCirclePunkt(2 * mKreisSegmentzahl - 1, 1)
 
         mSektorCircle = New AS_Circle(0, 0, mEllipseRadiusX)
-        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mCirclePunkt, IdentischToleranz <> 0)
+        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mCirclePunkt, IdentischToleranz)
 
         mEllipseRadiusX = pPfeilschaftbreite / 2
         mEllipseRadiusY = pPfeilschaftbreite / 2
         ReDim mEllipsePunkt(2 * mKreisSegmentzahl - 1, 1)
 
         mSektorCircle = New AS_Circle(0, 0, mEllipseRadiusX)
-        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mEllipsePunkt, IdentischToleranz <> 0)
+        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mEllipsePunkt, IdentischToleranz)
 
         ' Seeding the previous edge with the last ring point (index 7) makes the first pass join
         ' point 7 to point 0, which closes the ring without an extra step.
@@ -256,7 +256,7 @@ Partial Public Class AS_glDrawing
         mKreisSegmentzahl = 12
 
         mSektorCircle = New AS_Circle(0, 0, pKugelDurchmesser / 2)
-        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, False, mKugelPunkt, IdentischToleranz <> 0)
+        mSektorCircle.GetCirclePoints(mKreisSegmentzahl, False, mKugelPunkt, IdentischToleranz)
 
         pX3 = 0
         pY3 = 0
@@ -288,7 +288,7 @@ Partial Public Class AS_glDrawing
                 Next
             Else
                 mSektorCircle = New AS_Circle(0, 0, mEndAngleNext)
-                mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mEndAngle, IdentischToleranz <> 0)
+                mSektorCircle.GetCirclePoints(mKreisSegmentzahl, True, mEndAngle, IdentischToleranz)
             End If
 
             pX2 = mStartAngle(mKreisSegmentzahl - 1, 0)   'Ziel Startpunkt
