@@ -42,6 +42,8 @@ Public Class AS_MultiLing
 
         'push on Filename
         FileName = languageFileName
+        'clear Sections of the language loaded before
+        Sections.Clear()
 
         'create file if not exists
         If Not File.Exists(FileName) Then
@@ -227,7 +229,7 @@ Public Class AS_MultiLing
             End If
         End If
 
-        Return ""
+        Return pString
     End Function
 
     ''' <summary>
@@ -359,7 +361,7 @@ Public Class AS_MultiLing
                         End If
 
                         'Children
-                        For Each subItem As ToolStripDropDownItem In item.DropDownItems
+                        For Each subItem As ToolStripItem In item.DropDownItems
                             If subItem.Text <> "" Then
                                 If WriteMissingControlList(pSection, subItem.Name, subItem.Text, ini_ControlsFile, Control_ID) Then
                                     returnBool = True
