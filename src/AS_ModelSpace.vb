@@ -1452,7 +1452,7 @@ Public Class AS_ModelSpace
     End Function
     Public Function SetPLate(ByRef pID As Integer, ByRef pKoordinaten As AS_Panel.AS_ExportKoordinatenSystem, ByRef pStaerke As Double, ByRef pData() As AS_Panel.AS_ExportBisetKnot, ByRef pCount As Integer) As Boolean
         If pID > 0 Then
-            If Not _Plates.ContainsKey(pID) Then
+            If _Plates.ContainsKey(pID) Then
                 Dim tempPlate As AS_Plate = _Plates.Item(pID)
                 Return True
             End If

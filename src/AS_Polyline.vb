@@ -588,7 +588,7 @@ Public Class AS_Polyline
             End If
         Next
     End Sub
-    Public Function GetTeilPolyline(ByVal pX As Double, ByVal pKleinerX As Boolean, ByVal TeilPolyline As AS_Polyline) As Boolean
+    Public Function GetTeilPolyline(ByVal pX As Double, ByVal pKleinerX As Boolean, ByRef TeilPolyline As AS_Polyline) As Boolean
         TeilPolyline = New AS_Polyline(True)
         Dim ArrayList As New ArrayList
         Dim StartIndex As Integer

@@ -293,7 +293,7 @@ Public Class AS_Workspace
     ''' Writes the same record layout that SetAS_Data reads, so field positions must change in both
     ''' methods together.
     ''' </summary>
-    Public Function GetAS_Data(ByVal pDescription As String, ByRef pData() As AS_Panel.AS_ExportData)
+    Public Function GetAS_Data(ByRef pDescription As String, ByRef pData() As AS_Panel.AS_ExportData)
         pDescription = Description
         Dim DataCount = 6
         ' ReDim with upper bound 6 gives seven elements. Index 6 is left at its default values.
