@@ -111,7 +111,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_links_ziehen_verschiebt_mitte_ziehen_dreht()
+    Public Sub J6_links_und_rechts_ziehen_verschiebt_mitte_ziehen_dreht()
         Dim f = Hauptfenster
         Oeffnen(f.toolOeffnen, Modell("j6.a3d"))
         Dim k0 = Kamera()
@@ -122,6 +122,9 @@ Public Class JobTests
         Ziehen(MouseButtons.Middle, 300, 300, 400, 350)
         Dim k2 = Kamera()
         Assert.True(Math.Abs(k2(3) - k1(3)) + Math.Abs(k2(4) - k1(4)) + Math.Abs(k2(5) - k1(5)) > 0.01)
+        Ziehen(MouseButtons.Right, 300, 300, 400, 350)
+        Dim k3 = Kamera()
+        Assert.True(Math.Abs(k3(0) - k2(0)) + Math.Abs(k3(1) - k2(1)) + Math.Abs(k3(2) - k2(2)) > 0.01)
     End Sub
 
     <Fact>
