@@ -922,7 +922,7 @@ Public Class AS_Polyline
         Dim i As Integer = 0                        'Index des gelesenen Sortlistenvarrays
         Dim gLen As Double                          'tmp Wert
         Dim prevLen As Double                       'tmp wert
-        Dim punktErzeugt As Boolean = False               'Tmp flag
+        Dim punktErzeugt As Boolean = False         'Tmp flag
         Dim vertexPrev As AS_Vertex2d               'tmp Vertex
         Dim vertex As AS_Vertex2d                   'tmp vertex
         Dim gP As AS_Point2d                        'tmp punkt
@@ -1008,7 +1008,7 @@ Public Class AS_Polyline
         Dim vertexPrev As AS_Vertex2d               'tmp Vertex
         Dim gP As AS_Point2d                        'tmp punkt
         Dim tmpL As Double                          'tmp wert
-        Dim punktErzeugt As Boolean = False               'Tmp flag
+        Dim punktErzeugt As Boolean = False         'Tmp flag
         'ignoriere geschlossene Polylinien
         If Me._Lenght > AS_Static.IdentischToleranz AndAlso Me._IsClosed = False AndAlso pLenghtValues.Values.Count > 0 Then
             'Suchen der nächsten erreichten LenghtPoints--------------------------------
